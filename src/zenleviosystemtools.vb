@@ -465,6 +465,7 @@ Public Class ZenleVioSystemTools
             oCallDetails.Key1 = oCallTemplateDetails.Key1
             oCallDetails.Key1Text = oCallTemplateDetails.Key1Text
             oCallDetails.Key2 = oCallTemplateDetails.Key2
+            oCallDetails.Key2Text = oCallTemplateDetails.Key2Text
             oCallDetails.Key3 = oCallTemplateDetails.Key3
             oCallDetails.Key3Text = oCallTemplateDetails.Key3Text
             oCallDetails.LastName = oCallTemplateDetails.LastName
