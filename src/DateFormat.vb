@@ -75,7 +75,7 @@ Public Class DateFormat
             Case 2
                 strChar = strTempSect(3) & "-" & strTempSect(2) & "-" & strTempSect(1)
             Case Else
-                strChar = strTempSect(3) & "-" & strTempSect(2) & "-" & strTempSect(1)
+                strChar = strTempSect(3) & "-" & strTempSect(1) & "-" & strTempSect(2)
         End Select
         'put it all back together
         strFinal = Trim(strChar & strAppend)

@@ -1769,7 +1769,8 @@ Public Class IxvadorAssetDetails
 			CStr(oIxvadorAssetDetailsOld.IsUnderWarranty) & "<br>Start Date: " & _
 			CStr(oIxvadorAssetDetailsOld.WarrantyStartDate) & "<br>Expiry Date: " & _
 			CStr(oIxvadorAssetDetailsOld.WarrantyExpiryDate) & "<br>Warranty Details: " & _
-			HtmlText(oIxvadorAssetDetailsOld.WarrantyDetails) & "<br><br><br>to<br><br>Under Warranty: " & _
+			HtmlText(oIxvadorAssetDetailsOld.WarrantyDetails) & "<br><br><br>to<br><br>Warranty Type: " & _
+			HtmlText(GetWarrantyType(oIxvadorAssetDetailsNew.WarrantyTypeID)) & "<br>Under Warranty: " & _
 			CStr(oIxvadorAssetDetailsNew.IsUnderWarranty) & "<br>Start Date: " & _
 			CStr(oIxvadorAssetDetailsNew.WarrantyStartDate) & "<br>Expiry Date: " & _
 			CStr(oIxvadorAssetDetailsNew.WarrantyExpiryDate) & "<br>Warranty Details: " & _

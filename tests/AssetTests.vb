@@ -93,6 +93,8 @@ Public Class AssetTests
         Dim oNew As IxvadorAssetDetails = NewAsset(7003)
         oNew.AssetDisplayID = "PC-<7003>"
         oNew.AssetStatusID = 4
+        oOld.WarrantyTypeID = 1
+        oNew.WarrantyTypeID = 2
         Dim oAuditLog As New IxvadorAsset_AuditLog
         oAuditLog.ConnectionString = _strConnectionString
         Dim oSystemTools As New ZenleVioSystemTools
@@ -100,7 +102,7 @@ Public Class AssetTests
 
         oNew.GenerateAuditLogs(oOld, oNew, oAuditLog, 1, 2, oSystemTools.LoadSystemLabels())
 
-        Assert.Equal(2, CInt(_oStandIns.Scalar("SELECT COUNT(*) FROM tbl_IxvadorAssetAuditLog WHERE AssetID = 7003")))
+        Assert.Equal(3, CInt(_oStandIns.Scalar("SELECT COUNT(*) FROM tbl_IxvadorAssetAuditLog WHERE AssetID = 7003")))
         Dim intFirst As Integer = CInt(_oStandIns.Scalar("SELECT MIN(AssetActionCount) FROM tbl_IxvadorAssetAuditLog WHERE AssetID = 7003"))
         Assert.True(oAuditLog.Get_AuditLogDetails(intFirst))
         Assert.Equal("Asset Display ID Changed", oAuditLog.ActionName)
@@ -109,9 +111,12 @@ Public Class AssetTests
         Assert.True(oAuditLog.Get_AuditLogDetails(intFirst + 1))
         Assert.Equal("Asset Status Changed", oAuditLog.ActionName)
         Assert.Equal("Asset Status changed from<br><br>Ready for assignment<br><br>to<br><br>Retired", oAuditLog.Description)
+        Assert.True(oAuditLog.Get_AuditLogDetails(intFirst + 2))
+        Assert.StartsWith("Asset Warranty Details changed from<br><br>Warranty Type: Return to base<br>", oAuditLog.Description)
+        Assert.Contains("<br><br><br>to<br><br>Warranty Type: On-site, next business day<br>Under Warranty: False<br>", oAuditLog.Description)
 
         oNew.GenerateAuditLogs(oNew, oNew, oAuditLog, 1, 2, New Hashtable)
-        Assert.Equal(2, CInt(_oStandIns.Scalar("SELECT COUNT(*) FROM tbl_IxvadorAssetAuditLog WHERE AssetID = 7003")))
+        Assert.Equal(3, CInt(_oStandIns.Scalar("SELECT COUNT(*) FROM tbl_IxvadorAssetAuditLog WHERE AssetID = 7003")))
         Assert.False(oAuditLog.Get_AuditLogDetails(intFirst + 100))
     End Sub
 

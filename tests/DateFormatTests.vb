@@ -27,6 +27,9 @@ Public Class DateFormatTests
 
         oDateFormat.Region = 1
         Assert.Equal("2023-12-25", oDateFormat.CorrectFormat("12/25/2023"))
+
+        Dim oDefaultFormat As New ZenleVio.DateFormat
+        Assert.Equal("2024-03-07", oDefaultFormat.CorrectFormat("03/07/2024"))
     End Sub
 
     <Fact>
