@@ -1,7 +1,7 @@
 ' Stand-in for SQL Server: the engine behind the TDS server. Each database is the SQLite file
 ' <datafolder>/<DbName>.db; the T-SQL that clients and scripts send is translated to SQLite here.
 ' Declared SQL Server column types are kept as SQLite declared types (SS_INT, SS_BIT_INT,
-' SS_DATETIME_TEXT, SS_MONEY_REAL, SS_DECIMAL_REAL(p,s), SS_FLOAT, SS_NVARCHAR, SS_NTEXT) that
+' SS_DATETIME_TEXT, SS_MONEY_REAL, SS_NVARCHAR, SS_NTEXT) that
 ' Mono.Data.Sqlite does not convert; DATETIME columns hold 'yyyy-MM-dd HH:mm:ss.fff' text,
 ' normalised by triggers calling normdt().
 Imports System.Globalization
@@ -80,7 +80,6 @@ Namespace SqlServerStandIn
         Public Rows As List(Of Object())        ' values coerced to their column kind; Nothing is NULL
         Public Count As Long = -1               ' -1: no row count to report
         Public CurCmd As Integer
-        Public NewDatabase As String
     End Class
 
     Friend Class SqlFailure
@@ -96,7 +95,6 @@ Namespace SqlServerStandIn
     Friend Class SessionContext
         Public CurrentDb As String = "master"
         Public LastIdentity As Object = DBNull.Value
-        Public LastRowCount As Long
     End Class
 
     Friend Class ProcArg
@@ -125,8 +123,7 @@ Namespace SqlServerStandIn
         Private ReadOnly _dicAttached As New Dictionary(Of SqliteConnection, HashSet(Of String))
         Private Shared _blnRegistered As Boolean
         Private Const DateLiteral As String = "^\d{4}[-/]\d{1,2}[-/]\d{1,2}( \d{1,2}:\d{2}(:\d{2}(\.\d+)?)?( ?[AP]M)?)?$"
-        Private Const NowSql As String = "strftime('%Y-%m-%d %H:%M:%f','now','localtime')"
-        Private Shared ReadOnly _astrStarters() As String = {"SELECT", "INSERT", "UPDATE", "DELETE", "CREATE", "DROP", "ALTER", "DECLARE", "SET", "USE", "BACKUP", "RESTORE", "EXEC", "EXECUTE", "BEGIN", "COMMIT", "ROLLBACK", "PRINT", "TRUNCATE", "IF", "WHILE", "RETURN"}
+        Private Shared ReadOnly _astrStarters() As String = {"SELECT", "INSERT", "UPDATE", "DELETE", "CREATE", "SET", "BACKUP", "RESTORE"}
         Private Shared ReadOnly _astrDateFormats() As String = {"yyyy-MM-dd HH:mm:ss.fff", "yyyy-MM-dd HH:mm:ss", "yyyy/MM/dd hh:mm:ss tt", "yyyy/MM/dd HH:mm:ss", "yyyy-MM-dd hh:mm:ss tt", "yyyy/MM/dd h:mm:ss tt", "yyyy-MM-dd HH:mm:ss.FFFFFFF", "yyyy-MM-ddTHH:mm:ss", "yyyy-MM-ddTHH:mm:ss.FFFFFFF", "yyyy-MM-dd HH:mm", "yyyy/MM/dd HH:mm", "yyyy-MM-dd", "yyyy/MM/dd", "yyyyMMdd"}
 
         Public Sub New(ByVal strFolder As String)
@@ -194,20 +191,12 @@ Namespace SqlServerStandIn
             Dim d As String = If(strDecl, "").ToUpperInvariant()
             If d = "SS_INT" OrElse d = "INTEGER" Then
                 col.Kind = ColKind.Int4
-            ElseIf d = "SS_BIGINT" Then
-                col.Kind = ColKind.Int8
             ElseIf d = "SS_BIT_INT" Then
                 col.Kind = ColKind.Bit
             ElseIf d = "SS_DATETIME_TEXT" Then
                 col.Kind = ColKind.DateTime
             ElseIf d = "SS_MONEY_REAL" Then
                 col.Kind = ColKind.Dec : col.Scale = 4
-            ElseIf d.StartsWith("SS_DECIMAL_REAL") Then
-                col.Kind = ColKind.Dec
-                Dim m As Match = Regex.Match(d, ",\s*(\d+)")
-                col.Scale = If(m.Success, CInt(m.Groups(1).Value), 0)
-            ElseIf d = "SS_FLOAT" Then
-                col.Kind = ColKind.Float
             ElseIf d = "SS_NVARCHAR" OrElse d = "SS_NTEXT" Then
                 col.Kind = ColKind.NVarchar : col.IsMax = (d = "SS_NTEXT")
             Else
@@ -342,14 +331,7 @@ Namespace SqlServerStandIn
                 Dim lstDecls As List(Of List(Of Tok)) = SplitCommas(Tokenize(strParams), 0, -1)
                 Dim dicVars As New Dictionary(Of String, Object)
                 For Each lstDecl As List(Of Tok) In lstDecls
-                    Dim intEq As Integer = lstDecl.FindIndex(Function(x) x.IsOp("="))
-                    Dim objDefault As Object = DBNull.Value
-                    If intEq > 0 Then
-                        Dim lstExpr As List(Of Tok) = lstDecl.GetRange(intEq + 1, lstDecl.Count - intEq - 1)
-                        lstExpr.RemoveAll(Function(x) x.IsWord("OUTPUT", "OUT", "READONLY"))
-                        objDefault = Eval(ctx, lstExpr, dicVars)
-                    End If
-                    dicVars(lstDecl(0).Text) = objDefault
+                    dicVars(lstDecl(0).Text) = DBNull.Value
                 Next
                 Dim lstKeys As New List(Of String)
                 For i As Integer = 0 To args.Count - 1
@@ -512,8 +494,7 @@ Namespace SqlServerStandIn
                     Dim p As Tok = cur(cur.Count - 1)
                     Dim blnSame As Boolean = p.IsWord("ON", "UNION", "ALL", "EXCEPT", "INTERSECT", "AS") _
                         OrElse (tk.IsWord("SELECT") AndAlso cur(0).IsWord("INSERT") AndAlso Not blnBodySeen) _
-                        OrElse (tk.IsWord("SET") AndAlso cur(0).IsWord("UPDATE") AndAlso Not blnSetSeen) _
-                        OrElse (tk.IsWord("DROP", "SET") AndAlso cur(0).IsWord("ALTER"))
+                        OrElse (tk.IsWord("SET") AndAlso cur(0).IsWord("UPDATE") AndAlso Not blnSetSeen)
                     If Not blnSame Then
                         lstOut.Add(cur)
                         cur = New List(Of Tok)
@@ -530,7 +511,7 @@ Namespace SqlServerStandIn
 #End Region
 
 #Region "Translation"
-        ' dbo. and db.dbo. qualifiers, @@IDENTITY, functions, TOP, nested joins.
+        ' dbo. and db.dbo. qualifiers, @@IDENTITY, date literals, TOP 100 PERCENT, nested joins.
         Private Function Rewrite(ByVal lst As List(Of Tok), ByVal ctx As SessionContext, ByVal lstAttach As List(Of String)) As List(Of Tok)
             Dim o As New List(Of Tok)
             Dim dat As DateTime
@@ -555,30 +536,11 @@ Namespace SqlServerStandIn
                         Continue Do
                     End If
                 End If
-                Dim blnCall As Boolean = i + 2 < lst.Count AndAlso lst(i + 1).IsOp("(") AndAlso lst(i + 2).IsOp(")")
-                If tk.Text = "@@identity" OrElse (tk.IsWord("SCOPE_IDENTITY") AndAlso blnCall) Then
+                If tk.Text = "@@identity" Then
                     o.Add(New Tok(TokKind.Raw, If(IsDBNull(ctx.LastIdentity), "NULL", Convert.ToString(ctx.LastIdentity))))
-                    i += If(tk.Kind = TokKind.Var, 1, 3)
-                    Continue Do
-                ElseIf tk.Text = "@@rowcount" OrElse tk.Text = "@@error" Then
-                    o.Add(New Tok(TokKind.Raw, If(tk.Text = "@@error", "0", ctx.LastRowCount.ToString())))
-                ElseIf tk.IsWord("GETDATE") AndAlso blnCall Then
-                    o.Add(New Tok(TokKind.Raw, NowSql))
-                    i += 3
-                    Continue Do
-                ElseIf tk.IsWord("GETUTCDATE") AndAlso blnCall Then
-                    o.Add(New Tok(TokKind.Raw, "strftime('%Y-%m-%d %H:%M:%f','now')"))
-                    i += 3
-                    Continue Do
-                ElseIf tk.IsWord("CURRENT_TIMESTAMP") Then
-                    o.Add(New Tok(TokKind.Raw, NowSql))
-                ElseIf tk.IsWord("ISNULL") AndAlso i + 1 < lst.Count AndAlso lst(i + 1).IsOp("(") Then
-                    o.Add(New Tok(TokKind.Word, "IFNULL"))
-                ElseIf tk.IsWord("LEN") AndAlso i + 1 < lst.Count AndAlso lst(i + 1).IsOp("(") Then
-                    o.Add(New Tok(TokKind.Word, "LENGTH"))
                 ElseIf tk.Kind = TokKind.Str AndAlso Regex.IsMatch(tk.Text, DateLiteral) AndAlso ParseDate(tk.Text, dat) Then
                     o.Add(New Tok(TokKind.Str, FormatDate(dat)))        ' so it compares with stored dates
-                ElseIf Not tk.IsWord("CLUSTERED", "NONCLUSTERED") Then
+                Else
                     o.Add(tk)
                 End If
                 i += 1
@@ -586,37 +548,10 @@ Namespace SqlServerStandIn
             Return FixJoins(FixTop(o))
         End Function
 
-        ' SELECT [DISTINCT] TOP n ... becomes ... LIMIT n at the end of that SELECT; TOP n PERCENT goes.
+        ' TOP 100 PERCENT (all rows) goes.
         Private Shared Function FixTop(ByVal lst As List(Of Tok)) As List(Of Tok)
-            For i As Integer = 1 To lst.Count - 1
-                If i >= lst.Count Then Exit For
-                If Not (lst(i).IsWord("TOP") AndAlso lst(i - 1).IsWord("SELECT", "DISTINCT", "ALL")) Then Continue For
-                Dim lstN As New List(Of Tok)
-                Dim j As Integer = i + 1
-                If j < lst.Count AndAlso lst(j).IsOp("(") Then
-                    Dim k As Integer = MatchParen(lst, j)
-                    lstN.AddRange(lst.GetRange(j + 1, k - j - 1))
-                    j = k + 1
-                ElseIf j < lst.Count Then
-                    lstN.Add(lst(j))
-                    j += 1
-                End If
-                Dim blnPercent As Boolean = j < lst.Count AndAlso lst(j).IsWord("PERCENT")
-                If blnPercent Then j += 1
-                lst.RemoveRange(i, j - i)
-                If Not blnPercent Then
-                    Dim d As Integer = 0, e As Integer = i
-                    Do While e < lst.Count
-                        If lst(e).IsOp("(") Then d += 1
-                        If lst(e).IsOp(")") Then
-                            If d = 0 Then Exit Do
-                            d -= 1
-                        End If
-                        e += 1
-                    Loop
-                    lst.InsertRange(e, New Tok() {New Tok(TokKind.Word, "LIMIT")})
-                    lst.InsertRange(e + 1, lstN)
-                End If
+            For i As Integer = lst.Count - 3 To 0 Step -1
+                If lst(i).IsWord("TOP") AndAlso lst(i + 1).Text = "100" AndAlso lst(i + 2).IsWord("PERCENT") Then lst.RemoveRange(i, 3)
             Next
             Return lst
         End Function
@@ -662,19 +597,14 @@ Namespace SqlServerStandIn
             Return o
         End Function
 
-        Private Shared Function MapType(ByVal strType As String, ByVal strArgs As String) As String
+        Private Shared Function MapType(ByVal strType As String) As String
             Select Case strType.ToUpperInvariant()
-                Case "INT", "INTEGER", "SMALLINT", "TINYINT" : Return "SS_INT"
-                Case "BIGINT" : Return "SS_BIGINT"
+                Case "INT" : Return "SS_INT"
                 Case "BIT" : Return "SS_BIT_INT"
-                Case "DATETIME", "SMALLDATETIME", "DATETIME2", "DATE" : Return "SS_DATETIME_TEXT"
-                Case "MONEY", "SMALLMONEY" : Return "SS_MONEY_REAL"
-                Case "DECIMAL", "NUMERIC" : Return "SS_DECIMAL_REAL(" & If(strArgs = "", "18,0", strArgs) & ")"
-                Case "FLOAT", "REAL" : Return "SS_FLOAT"
-                Case "NTEXT", "TEXT", "XML" : Return "SS_NTEXT COLLATE NOCASE"
-                Case "NVARCHAR", "VARCHAR", "NCHAR", "CHAR", "UNIQUEIDENTIFIER", "SYSNAME"
-                    Return If(strArgs.ToUpperInvariant() = "MAX", "SS_NTEXT", "SS_NVARCHAR") & " COLLATE NOCASE"
-                Case "IMAGE", "VARBINARY", "BINARY" : Return "BLOB"
+                Case "DATETIME" : Return "SS_DATETIME_TEXT"
+                Case "MONEY" : Return "SS_MONEY_REAL"
+                Case "NTEXT" : Return "SS_NTEXT COLLATE NOCASE"
+                Case "NVARCHAR" : Return "SS_NVARCHAR COLLATE NOCASE"
                 Case Else : Return strType
             End Select
         End Function
@@ -683,83 +613,32 @@ Namespace SqlServerStandIn
             Return """" & s.Replace("""", """""") & """"
         End Function
 
-        ' CREATE TABLE: IDENTITY columns become INTEGER PRIMARY KEY AUTOINCREMENT, text columns
-        ' COLLATE NOCASE, and each DATETIME column gets triggers that normalise what is written.
+        ' CREATE TABLE name (column TYPE[(n)] [IDENTITY(1,1)] [NOT NULL] [PRIMARY KEY], ...): IDENTITY
+        ' columns become INTEGER PRIMARY KEY AUTOINCREMENT, text columns COLLATE NOCASE, and each
+        ' DATETIME column gets triggers that normalise what is written.
         Private Sub CreateTable(ByVal ctx As SessionContext, ByVal lst0 As List(Of Tok))
-            Dim lstAttach As New List(Of String)
-            Dim lst As List(Of Tok) = Rewrite(lst0, ctx, lstAttach)
+            Dim lst As List(Of Tok) = Rewrite(lst0, ctx, New List(Of String))
             Dim p As Integer = lst.FindIndex(Function(x) x.IsOp("("))
             Dim strTable As String = lst(p - 1).Text
-            Dim strSchema As String = If(p >= 4 AndAlso lst(p - 2).IsOp("."), Quote(lst(p - 3).Text) & ".", "")
-            Dim lstItems As List(Of List(Of Tok)) = SplitCommas(lst, p + 1, MatchParen(lst, p))
-            Dim blnIdentity As Boolean = lstItems.Any(Function(it) it.Any(Function(x) x.IsWord("IDENTITY")))
             Dim lstDefs As New List(Of String), lstDates As New List(Of String)
-            For Each it As List(Of Tok) In lstItems
-                Dim k As Integer = If(it(0).IsWord("CONSTRAINT"), 2, 0)
-                If it(k).IsWord("PRIMARY", "UNIQUE", "FOREIGN", "CHECK") Then
-                    If it(k).IsWord("UNIQUE") OrElse (it(k).IsWord("PRIMARY") AndAlso Not blnIdentity) Then lstDefs.Add(JoinSql(it.GetRange(k, it.Count - k)))
-                    Continue For
-                End If
+            For Each it As List(Of Tok) In SplitCommas(lst, p + 1, MatchParen(lst, p))
                 Dim strCol As String = it(0).Text
-                Dim strType As String = it(1).Text
-                Dim j As Integer = 2
-                Dim strArgs As String = ""
-                If j < it.Count AndAlso it(j).IsOp("(") Then
-                    Dim e As Integer = MatchParen(it, j)
-                    strArgs = JoinSql(it.GetRange(j + 1, e - j - 1))
-                    j = e + 1
-                End If
-                Dim blnIdent As Boolean = False, blnNotNull As Boolean = False, blnPk As Boolean = False, blnUnique As Boolean = False
-                Dim strDefault As String = Nothing
-                Do While j < it.Count
-                    Dim x As Tok = it(j)
-                    If x.IsWord("IDENTITY") Then
-                        blnIdent = True
-                        j += 1
-                        If j < it.Count AndAlso it(j).IsOp("(") Then j = MatchParen(it, j) + 1
-                    ElseIf x.IsWord("NOT") Then
-                        blnNotNull = True : j += 2
-                    ElseIf x.IsWord("PRIMARY") Then
-                        blnPk = True : j += 2
-                    ElseIf x.IsWord("UNIQUE") Then
-                        blnUnique = True : j += 1
-                    ElseIf x.IsWord("CONSTRAINT", "COLLATE") Then
-                        j += 2
-                    ElseIf x.IsWord("DEFAULT") AndAlso j + 1 < it.Count Then
-                        Dim e As Integer = j + 2
-                        If it(j + 1).IsOp("(") Then
-                            e = MatchParen(it, j + 1) + 1
-                        ElseIf it(j + 1).IsOp("-") OrElse it(j + 1).IsOp("+") Then
-                            e = j + 3
-                        ElseIf it(j + 1).Kind = TokKind.Word AndAlso j + 2 < it.Count AndAlso it(j + 2).IsOp("(") Then
-                            e = MatchParen(it, j + 2) + 1
-                        End If
-                        strDefault = JoinSql(it.GetRange(j + 1, Math.Min(e, it.Count) - j - 1))
-                        j = e
-                    ElseIf x.IsWord("REFERENCES", "CHECK") Then
-                        Exit Do
-                    Else
-                        j += 1
-                    End If
-                Loop
-                If blnIdent Then
+                Dim strType As String = MapType(it(1).Text)
+                If it.Any(Function(x) x.IsWord("IDENTITY")) Then
                     lstDefs.Add(Quote(strCol) & " INTEGER PRIMARY KEY AUTOINCREMENT")
                 Else
-                    lstDefs.Add(Quote(strCol) & " " & MapType(strType, strArgs) & If(blnNotNull, " NOT NULL", "") & If(blnPk, " PRIMARY KEY", "") _
-                                & If(blnUnique, " UNIQUE", "") & If(strDefault Is Nothing, "", " DEFAULT (" & strDefault & ")"))
+                    lstDefs.Add(Quote(strCol) & " " & strType & If(it.Any(Function(x) x.IsWord("NOT")), " NOT NULL", "") _
+                                & If(it.Any(Function(x) x.IsWord("PRIMARY")), " PRIMARY KEY", ""))
                 End If
-                If MapType(strType, "") = "SS_DATETIME_TEXT" Then lstDates.Add(strCol)
+                If strType = "SS_DATETIME_TEXT" Then lstDates.Add(strCol)
             Next
             Dim cn As SqliteConnection = Conn(ctx.CurrentDb)
-            For Each strDb As String In lstAttach
-                Attach(cn, strDb)
-            Next
-            Exec(cn, "CREATE TABLE " & strSchema & Quote(strTable) & " (" & String.Join(", ", lstDefs) & ")")
+            Exec(cn, "CREATE TABLE " & Quote(strTable) & " (" & String.Join(", ", lstDefs) & ")")
             For Each strCol As String In lstDates
                 Dim strWhen As String = " ON " & Quote(strTable) & " WHEN NEW." & Quote(strCol) & " IS NOT normdt(NEW." & Quote(strCol) & ") BEGIN UPDATE " & Quote(strTable) _
                     & " SET " & Quote(strCol) & " = normdt(" & Quote(strCol) & ") WHERE rowid = NEW.rowid; END"
-                Exec(cn, "CREATE TRIGGER " & strSchema & Quote("__dt_" & strTable & "_" & strCol & "_i") & " AFTER INSERT" & strWhen)
-                Exec(cn, "CREATE TRIGGER " & strSchema & Quote("__dt_" & strTable & "_" & strCol & "_u") & " AFTER UPDATE OF " & Quote(strCol) & strWhen)
+                Exec(cn, "CREATE TRIGGER " & Quote("__dt_" & strTable & "_" & strCol & "_i") & " AFTER INSERT" & strWhen)
+                Exec(cn, "CREATE TRIGGER " & Quote("__dt_" & strTable & "_" & strCol & "_u") & " AFTER UPDATE OF " & Quote(strCol) & strWhen)
             Next
         End Sub
 #End Region
@@ -794,55 +673,22 @@ Namespace SqlServerStandIn
             Dim r As New StatementResult
             Dim t0 As Tok = lst(0)
             Dim t1 As Tok = If(lst.Count > 1, lst(1), New Tok(TokKind.Op, ""))
-            If t0.IsWord("USE") Then
-                If Not DbExists(t1.Text) Then Throw New SqlFailure(911, "Database '" & t1.Text & "' does not exist. Make sure that the name is entered correctly.")
-                ctx.CurrentDb = CanonicalName(t1.Text)
-                r.NewDatabase = ctx.CurrentDb
-            ElseIf t0.IsWord("CREATE") AndAlso t1.IsWord("DATABASE") Then
-                If File.Exists(DbFile(lst(2).Text)) Then Throw New SqlFailure(1801, "Database '" & lst(2).Text & "' already exists. Choose a different database name.")
-                Conn(lst(2).Text)
-            ElseIf t0.IsWord("CREATE") AndAlso t1.IsWord("PROC", "PROCEDURE") Then
+            If t0.IsWord("CREATE") AndAlso t1.IsWord("PROC", "PROCEDURE") Then
                 CreateProc(ctx, lst)
             ElseIf t0.IsWord("CREATE") AndAlso t1.IsWord("TABLE") Then
                 CreateTable(ctx, lst)
-            ElseIf t0.IsWord("DROP") AndAlso t1.IsWord("PROC", "PROCEDURE") Then
-                Using cmd As New SqliteCommand("DELETE FROM __procs WHERE name = @n", Conn(ctx.CurrentDb))
-                    cmd.Parameters.AddWithValue("@n", lst(lst.Count - 1).Text)
-                    cmd.ExecuteNonQuery()
-                End Using
-            ElseIf t0.IsWord("DROP") AndAlso t1.IsWord("DATABASE") Then
-                CloseAll()
-                File.Delete(DbFile(lst(2).Text))
             ElseIf t0.IsWord("BACKUP", "RESTORE") Then
-                BackupRestore(lst, dicVars)
-            ElseIf t0.IsWord("DECLARE") Then
-                For Each it As List(Of Tok) In SplitCommas(lst, 1, -1)
-                    Dim intEq As Integer = it.FindIndex(Function(x) x.IsOp("="))
-                    dicVars(it(0).Text) = If(intEq > 0, Eval(ctx, it.GetRange(intEq + 1, it.Count - intEq - 1), dicVars), DBNull.Value)
-                Next
+                BackupRestore(lst)
             ElseIf t0.IsWord("SET") Then
-                ' SET @var = expr; SET options (NOCOUNT, FMTONLY, ...) are accepted and ignored.
-                If t1.Kind = TokKind.Var AndAlso lst.Count > 3 AndAlso lst(2).IsOp("=") Then dicVars(t1.Text) = Eval(ctx, lst.GetRange(3, lst.Count - 3), dicVars)
+                ' SET options (NOCOUNT, FMTONLY, ...) are accepted and ignored.
             ElseIf t0.IsWord("SELECT") AndAlso t1.Kind = TokKind.Var AndAlso lst.Count > 3 AndAlso lst(2).IsOp("=") Then
                 AssignSelect(ctx, lst, dicVars)
-            ElseIf t0.IsWord("EXEC", "EXECUTE") Then
-                ExecProc(ctx, lst, dicVars, results)
-            ElseIf t0.IsWord("BEGIN", "COMMIT", "ROLLBACK", "PRINT", "SAVE", "RETURN") Then
-                ' Transactions are not kept: every statement commits on its own.
             ElseIf t0.IsWord("SELECT") Then
                 r = Query(ctx, lst, dicVars)
-            ElseIf t0.IsWord("INSERT", "UPDATE", "DELETE", "TRUNCATE", "ALTER", "CREATE", "DROP") Then
-                If t0.IsWord("TRUNCATE") Then
-                    lst = New List(Of Tok)(lst)
-                    lst(0) = New Tok(TokKind.Word, "DELETE")
-                    lst(1) = New Tok(TokKind.Word, "FROM")
-                End If
+            ElseIf t0.IsWord("INSERT", "UPDATE", "DELETE") Then
                 Using cmd As SqliteCommand = Prepare(ctx, lst, dicVars)
-                    Dim intRows As Integer = cmd.ExecuteNonQuery()
-                    If t0.IsWord("INSERT", "UPDATE", "DELETE") Then
-                        r.Count = intRows
-                        r.CurCmd = If(t0.IsWord("INSERT"), &HC3, If(t0.IsWord("DELETE"), &HC4, &HC5))
-                    End If
+                    r.Count = cmd.ExecuteNonQuery()
+                    r.CurCmd = If(t0.IsWord("INSERT"), &HC3, If(t0.IsWord("DELETE"), &HC4, &HC5))
                     If t0.IsWord("INSERT") Then
                         Using cmdId As New SqliteCommand("SELECT last_insert_rowid()", cmd.Connection)
                             ctx.LastIdentity = cmdId.ExecuteScalar()
@@ -852,7 +698,6 @@ Namespace SqlServerStandIn
             Else
                 Throw New SqlFailure(156, "Incorrect syntax near '" & t0.Text & "' (not supported by this SQL Server stand-in).")
             End If
-            ctx.LastRowCount = Math.Max(r.Count, 0)
             results.Add(r)
         End Sub
 
@@ -915,13 +760,6 @@ Namespace SqlServerStandIn
             Return r
         End Function
 
-        Private Function Eval(ByVal ctx As SessionContext, ByVal lstExpr As List(Of Tok), ByVal dicVars As Dictionary(Of String, Object)) As Object
-            Dim lst As New List(Of Tok) From {New Tok(TokKind.Word, "SELECT")}
-            lst.AddRange(lstExpr)
-            Dim lstRows As List(Of Object()) = QueryRaw(ctx, lst, dicVars, New List(Of String), New List(Of String))
-            Return If(lstRows.Count = 0, DBNull.Value, lstRows(0)(0))
-        End Function
-
         ' SELECT @a = x, @b = y FROM ...: the variables take the last row's values.
         Private Sub AssignSelect(ByVal ctx As SessionContext, ByVal lst As List(Of Tok), ByVal dicVars As Dictionary(Of String, Object))
             Dim intFrom As Integer = lst.Count, d As Integer = 0
@@ -968,43 +806,14 @@ Namespace SqlServerStandIn
             End Using
         End Sub
 
-        ' EXEC name [@p =] value [OUTPUT], ...
-        Private Sub ExecProc(ByVal ctx As SessionContext, ByVal lst As List(Of Tok), ByVal dicVars As Dictionary(Of String, Object), ByVal results As List(Of StatementResult))
-            Dim i As Integer = 1
-            Do While i < lst.Count AndAlso (lst(i).IsName() OrElse lst(i).IsOp("."))
-                i += 1
-            Loop
-            Dim strName As String = lst(i - 1).Text
-            Dim args As New List(Of ProcArg), lstOutVars As New List(Of String)
-            For Each it As List(Of Tok) In SplitCommas(lst, i, -1)
-                Dim a As New ProcArg
-                If it.Count > 2 AndAlso it(0).Kind = TokKind.Var AndAlso it(1).IsOp("=") Then
-                    a.Name = it(0).Text
-                    it = it.GetRange(2, it.Count - 2)
-                End If
-                If it(it.Count - 1).IsWord("OUTPUT", "OUT") Then
-                    a.IsOutput = True
-                    it = it.GetRange(0, it.Count - 1)
-                End If
-                a.Value = If(it.Count = 1 AndAlso it(0).Kind = TokKind.Var AndAlso dicVars.ContainsKey(it(0).Text), dicVars(it(0).Text), Eval(ctx, it, dicVars))
-                lstOutVars.Add(If(a.IsOutput AndAlso it.Count = 1 AndAlso it(0).Kind = TokKind.Var, it(0).Text, Nothing))
-                args.Add(a)
-            Next
-            CallProcedure(ctx, strName, args, results)
-            For k As Integer = 0 To args.Count - 1
-                If lstOutVars(k) IsNot Nothing Then dicVars(lstOutVars(k)) = args(k).Value
-            Next
-        End Sub
-
         ' BACKUP DATABASE name TO DISK = 'file' / RESTORE DATABASE name FROM DISK = 'file': a copy
         ' of the database file, with every cached connection closed around it.
-        Private Sub BackupRestore(ByVal lst As List(Of Tok), ByVal dicVars As Dictionary(Of String, Object))
+        Private Sub BackupRestore(ByVal lst As List(Of Tok))
             Dim intDisk As Integer = lst.FindIndex(Function(x) x.IsWord("DISK"))
             If lst.Count < 3 OrElse Not lst(1).IsWord("DATABASE") OrElse intDisk < 0 OrElse intDisk + 2 >= lst.Count Then
                 Throw New SqlFailure(156, "Only BACKUP DATABASE name TO DISK = 'file' and RESTORE DATABASE name FROM DISK = 'file' are supported.")
             End If
-            Dim tkFile As Tok = lst(intDisk + 2)
-            Dim strFile As String = If(tkFile.Kind = TokKind.Var, Convert.ToString(dicVars(tkFile.Text)), tkFile.Text)
+            Dim strFile As String = lst(intDisk + 2).Text
             If Not Path.IsPathRooted(strFile) Then strFile = Path.Combine(_strFolder, strFile)
             Dim strDb As String = lst(2).Text
             If lst(0).IsWord("BACKUP") Then

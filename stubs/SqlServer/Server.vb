@@ -1,6 +1,6 @@
 ' Stand-in for SQL Server: a TDS 7.4 server on 127.0.0.1 that Mono's System.Data.SqlClient logs
-' into (PRELOGIN without encryption, LOGIN7 as sa, SQL batches, RPC calls, attention, transaction
-' requests), one thread per connection, running the SQL through SqlEngine.
+' into (PRELOGIN without encryption, LOGIN7 as sa, SQL batches, RPC calls, attention), one thread
+' per connection, running the SQL through SqlEngine.
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Threading
@@ -385,9 +385,7 @@ Namespace SqlServerStandIn
         Private ReadOnly _intSpid As Integer
         Private _intPacketSize As Integer = 4096
         Private _intPacketId As Integer
-        Private _strLoginDb As String = "master"
         Private ReadOnly _ctx As New SessionContext
-        Private ReadOnly _abTranDescriptor() As Byte = {1, 0, 0, 0, 0, 0, 0, 0}
 
         Public Sub New(ByVal srv As Server, ByVal cli As TcpClient, ByVal intSpid As Integer)
             _srv = srv
@@ -399,10 +397,9 @@ Namespace SqlServerStandIn
         Public Sub Run()
             Try
                 Do
-                    Dim intType, intStatus As Integer
-                    Dim abMsg() As Byte = ReadMessage(intType, intStatus)
+                    Dim intType As Integer
+                    Dim abMsg() As Byte = ReadMessage(intType)
                     If abMsg Is Nothing Then Exit Do
-                    If (intStatus And &H18) <> 0 Then _ctx.CurrentDb = _strLoginDb     ' connection reset from the pool
                     Select Case intType
                         Case 18 : SendPrelogin()
                         Case 16 : If Not Login(abMsg) Then Exit Do
@@ -412,7 +409,6 @@ Namespace SqlServerStandIn
                             Dim w As New TdsWriter
                             w.Done(&HFD, &H20, 0, 0)
                             Send(w)
-                        Case 14 : TransactionRequest(abMsg)
                         Case Else : Exit Do
                     End Select
                 Loop
@@ -437,17 +433,12 @@ Namespace SqlServerStandIn
         End Function
 
         ' A whole message: packets up to the one marked end-of-message.
-        Private Function ReadMessage(ByRef intType As Integer, ByRef intStatus As Integer) As Byte()
+        Private Function ReadMessage(ByRef intType As Integer) As Byte()
             Dim ms As New MemoryStream
-            Dim blnFirst As Boolean = True
             Do
                 Dim abHead() As Byte = ReadFully(8)
                 If abHead Is Nothing Then Return Nothing
-                If blnFirst Then
-                    intType = abHead(0)
-                    intStatus = abHead(1)
-                    blnFirst = False
-                End If
+                intType = abHead(0)
                 Dim intLen As Integer = abHead(2) * 256 + abHead(3)
                 If intLen > 8 Then
                     Dim abBody() As Byte = ReadFully(intLen - 8)
@@ -512,10 +503,9 @@ Namespace SqlServerStandIn
                 Send(w)
                 Return False
             End If
-            _strLoginDb = _srv.Engine.CanonicalName(strDb)
-            _ctx.CurrentDb = _strLoginDb
+            _ctx.CurrentDb = _srv.Engine.CanonicalName(strDb)
             Dim intRequested As Integer = BitConverter.ToInt32(ab, 8)
-            w.EnvChange(1, _strLoginDb, "master")
+            w.EnvChange(1, _ctx.CurrentDb, "master")
             w.EnvChangeBytes(7, TdsWriter.Collation, New Byte() {})
             Dim strProg As String = "Microsoft SQL Server"
             w.B(&HAD) : w.U16(1 + 4 + 1 + 2 * strProg.Length + 4) : w.B(1)
@@ -533,7 +523,6 @@ Namespace SqlServerStandIn
         ' Each statement's results and DONE (DONEINPROC inside an RPC).
         Private Sub WriteResults(ByVal w As TdsWriter, ByVal results As List(Of StatementResult), ByVal blnInProc As Boolean)
             For Each r As StatementResult In results
-                If r.NewDatabase IsNot Nothing Then w.EnvChange(1, r.NewDatabase, "master")
                 If r.Columns IsNot Nothing Then
                     w.ColMetadata(r.Columns)
                     For Each aobjRow As Object() In r.Rows
@@ -616,21 +605,6 @@ Namespace SqlServerStandIn
                 Next
                 w.Done(&HFE, 0, &HE0, 0)
             End If
-            Send(w)
-        End Sub
-
-        ' Transactions are not kept; begin, commit and rollback are acknowledged as SQL Server does.
-        Private Sub TransactionRequest(ByVal ab() As Byte)
-            Dim r As New TdsReader(ab)
-            r.SkipAllHeaders()
-            Dim intRequest As Integer = If(r.Pos + 2 <= ab.Length, r.U16(), 0)
-            Dim w As New TdsWriter
-            Select Case intRequest
-                Case 5 : w.EnvChangeBytes(8, _abTranDescriptor, New Byte() {})
-                Case 7 : w.EnvChangeBytes(9, New Byte() {}, _abTranDescriptor)
-                Case 8 : w.EnvChangeBytes(10, New Byte() {}, _abTranDescriptor)
-            End Select
-            w.Done(&HFD, 0, 0, 0)
             Send(w)
         End Sub
     End Class
