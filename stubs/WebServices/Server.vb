@@ -4,7 +4,7 @@
 ' acc.employeeData: GetEmployeeByUserName only, a DataSet from a small employee directory file).
 ' Served with System.Net.HttpListener on http://127.0.0.1:PORT/; any path works, e.g.
 ' /SystemService.asmx and /EmployeeData.asmx. The method is taken from the SOAP body's first
-' element (or the SOAPAction header); an unknown method or a failure gives a SOAP fault (HTTP 500).
+' element; an unknown method or a failure gives a SOAP fault (HTTP 500).
 Imports System.IO
 Imports System.Net
 Imports System.Text
@@ -71,47 +71,12 @@ Namespace WebServicesStandIn
         Private Sub HandleRequest(ByVal objState As Object)
             Dim objContext As HttpListenerContext = CType(objState, HttpListenerContext)
             Try
-                If objContext.Request.HttpMethod <> "POST" Then
-                    WriteResponse(objContext, 200, "text/plain; charset=utf-8", "SOAP 1.1 stand-in: SystemService (Get_NewCall, Get_NewActionCount, Get_NewCallAction) and EmployeeData (GetEmployeeByUserName). POST SOAP requests to any path." & vbCrLf)
-                    Exit Sub
-                End If
-
-                Dim strBody As String
-                Using objReader As New StreamReader(objContext.Request.InputStream, Encoding.UTF8)
-                    strBody = objReader.ReadToEnd()
-                End Using
-
                 Dim objRequest As New XmlDocument
-                Dim objMethod As XmlElement = Nothing
-                Dim strMethod As String = ""
-                Try
-                    If strBody.Trim() <> "" Then objRequest.LoadXml(strBody)
-                    Dim objNsMgr As New XmlNamespaceManager(objRequest.NameTable)
-                    objNsMgr.AddNamespace("soap", SOAP_NS)
-                    Dim objBodyNode As XmlNode = Nothing
-                    If objRequest.DocumentElement IsNot Nothing Then objBodyNode = objRequest.SelectSingleNode("/soap:Envelope/soap:Body", objNsMgr)
-                    If objBodyNode IsNot Nothing Then
-                        For Each objChild As XmlNode In objBodyNode.ChildNodes
-                            If objChild.NodeType = XmlNodeType.Element Then
-                                objMethod = CType(objChild, XmlElement)
-                                Exit For
-                            End If
-                        Next
-                    End If
-                Catch ex As XmlException
-                    WriteFault(objContext, "soap:Client", "The request is not valid XML: " & ex.Message)
-                    Exit Sub
-                End Try
-
-                If objMethod IsNot Nothing Then
-                    strMethod = objMethod.LocalName
-                Else
-                    Dim strAction As String = objContext.Request.Headers("SOAPAction")
-                    If strAction IsNot Nothing Then
-                        strAction = strAction.Trim(""""c, " "c)
-                        strMethod = strAction.Substring(strAction.LastIndexOf("/") + 1)
-                    End If
-                End If
+                objRequest.Load(objContext.Request.InputStream)
+                Dim objNsMgr As New XmlNamespaceManager(objRequest.NameTable)
+                objNsMgr.AddNamespace("soap", SOAP_NS)
+                Dim objMethod As XmlElement = CType(objRequest.SelectSingleNode("/soap:Envelope/soap:Body/*", objNsMgr), XmlElement)
+                Dim strMethod As String = If(objMethod Is Nothing, "", objMethod.LocalName)
 
                 Dim strResponseBody As String
                 Select Case strMethod
@@ -122,13 +87,8 @@ Namespace WebServicesStandIn
                     Case "Get_NewCallAction"
                         strResponseBody = IntegerResponse(strMethod, Get_NextCounter("CallActionID"))
                     Case "GetEmployeeByUserName"
-                        Dim strUserName As String = ""
-                        If objMethod IsNot Nothing Then
-                            For Each objChild As XmlNode In objMethod.ChildNodes
-                                If objChild.NodeType = XmlNodeType.Element AndAlso objChild.LocalName = "UserName" Then strUserName = objChild.InnerText
-                            Next
-                        End If
-                        strResponseBody = DataSetResponse(strMethod, GetEmployeeByUserName(strUserName))
+                        Dim objUserName As XmlNode = objMethod.SelectSingleNode("*[local-name()='UserName']")
+                        strResponseBody = DataSetResponse(strMethod, GetEmployeeByUserName(If(objUserName Is Nothing, "", objUserName.InnerText)))
                     Case Else
                         WriteFault(objContext, "soap:Client", "Server did not recognize the value of HTTP Header SOAPAction or body element: '" & strMethod & "'.")
                         Exit Sub
