@@ -23,7 +23,6 @@ Namespace SqlServerStandIn
                 End Select
                 i += 2
             Loop
-            Directory.CreateDirectory(strData)
             Dim srv As New Server(intPort, strData, strPassword)
             For Each astrScript As String() In lstScripts
                 srv.RunScript(astrScript(0), astrScript(1))

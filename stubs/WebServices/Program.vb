@@ -1,7 +1,7 @@
 ' Command line host for the SOAP web service stand-ins (SystemService and EmployeeData, see Server.vb):
 '   WebServices.exe --port N --connection "CONNSTRING" [--employees FILE]
 ' The connection string is the Ixvador Assets database's; the employees file defaults to
-' employees.xml beside the exe, else stubs/WebServices/employees.xml above it. Runs until killed.
+' employees.xml beside the exe. Runs until killed.
 Imports System.IO
 Imports System.Threading
 
@@ -26,8 +26,8 @@ Namespace WebServicesStandIn
                 i += 1
             Loop
             If intPort <= 0 OrElse strConnection = "" Then Return Usage()
-            If strEmployees = "" Then strEmployees = FindEmployeeFile()
-            If strEmployees = "" OrElse Not File.Exists(strEmployees) Then
+            If strEmployees = "" Then strEmployees = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "employees.xml")
+            If Not File.Exists(strEmployees) Then
                 Console.Error.WriteLine("Employee file not found: " & strEmployees)
                 Return 2
             End If
@@ -42,18 +42,6 @@ Namespace WebServicesStandIn
         Private Function Usage() As Integer
             Console.Error.WriteLine("Usage: WebServices.exe --port N --connection ""CONNSTRING"" [--employees FILE]")
             Return 1
-        End Function
-
-        Private Function FindEmployeeFile() As String
-            Dim strDir As String = AppDomain.CurrentDomain.BaseDirectory
-            If File.Exists(Path.Combine(strDir, "employees.xml")) Then Return Path.Combine(strDir, "employees.xml")
-            Dim objDir As DirectoryInfo = New DirectoryInfo(strDir)
-            Do While objDir IsNot Nothing
-                Dim strCandidate As String = Path.Combine(objDir.FullName, "stubs", "WebServices", "employees.xml")
-                If File.Exists(strCandidate) Then Return strCandidate
-                objDir = objDir.Parent
-            Loop
-            Return ""
         End Function
 
     End Module
