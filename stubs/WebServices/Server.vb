@@ -90,7 +90,7 @@ Namespace WebServicesStandIn
                         Dim objUserName As XmlNode = objMethod.SelectSingleNode("*[local-name()='UserName']")
                         strResponseBody = DataSetResponse(strMethod, GetEmployeeByUserName(If(objUserName Is Nothing, "", objUserName.InnerText)))
                     Case Else
-                        WriteFault(objContext, "soap:Client", "Server did not recognize the value of HTTP Header SOAPAction or body element: '" & strMethod & "'.")
+                        WriteFault(objContext, "soap:Client", "Server did not recognize the body element: '" & strMethod & "'.")
                         Exit Sub
                 End Select
 
