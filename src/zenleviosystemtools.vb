@@ -124,27 +124,21 @@ Public Class ZenleVioSystemTools
 
         If intID = 0 Then
             'try legacy version
-            Dim strSQL As String = "SELECT CallID From tbl_Counters Where RecID=1"
+            ' One statement raises the counter and returns the number it now holds, so callers
+            ' at the same time never get the same number. The column holds the last number
+            ' issued: 1041 becomes 1042, and 1042 is returned.
+            Dim strSQL As String = "UPDATE tbl_Counters SET CallID = CallID + 1 OUTPUT INSERTED.CallID Where RecID=1"
             Dim drdNewID As SqlDataReader
-            Dim intUpdated As Integer
 
             drdNewID = SqlHelper.ExecuteReader(_strConnectionString, CommandType.Text, strSQL)
 
-            ' With no RecID=1 row, intID stays 0, the update below matches nothing, and 0 is
-            ' returned.
+            ' With no RecID=1 row, nothing is updated, intID stays 0, and 0 is returned.
             If drdNewID.Read Then
                 intID = CInt(drdNewID("CallID"))
-                intID += 1
             End If
 
             drdNewID.Close()
             drdNewID = Nothing
-
-            ' This stores the number being issued, so the column holds the last issued value: 1041
-            ' is read, and 1042 is returned and written.
-            strSQL = "UPDATE tbl_Counters SET CallID = " & CStr(intID) & " Where RecID=1"
-
-            intUpdated = SqlHelper.ExecuteNonQuery(_strConnectionString, CommandType.Text, strSQL)
         End If
 
         dbs = Nothing
@@ -211,23 +205,17 @@ Public Class ZenleVioSystemTools
 
         If intID = 0 Then
             'try legacy version
-            Dim strSQL As String = "SELECT ActionCount From tbl_Counters Where RecID=1"
+            Dim strSQL As String = "UPDATE tbl_Counters SET ActionCount = ActionCount + 1 OUTPUT INSERTED.ActionCount Where RecID=1"
             Dim drdNewID As SqlDataReader
-            Dim intUpdated As Integer
 
             drdNewID = SqlHelper.ExecuteReader(_strConnectionString, CommandType.Text, strSQL)
 
             If drdNewID.Read Then
                 intID = CInt(drdNewID("ActionCount"))
-                intID += 1
             End If
 
             drdNewID.Close()
             drdNewID = Nothing
-
-            strSQL = "UPDATE tbl_Counters SET ActionCount = " & CStr(intID) & " Where RecID=1"
-
-            intUpdated = SqlHelper.ExecuteNonQuery(_strConnectionString, CommandType.Text, strSQL)
         End If
 
         dbs = Nothing
@@ -294,23 +282,17 @@ Public Class ZenleVioSystemTools
 
         If intID = 0 Then
             'try legacy version
-            Dim strSQL As String = "SELECT CallActionID From tbl_Counters Where RecID=1"
+            Dim strSQL As String = "UPDATE tbl_Counters SET CallActionID = CallActionID + 1 OUTPUT INSERTED.CallActionID Where RecID=1"
             Dim drdNewID As SqlDataReader
-            Dim intUpdated As Integer
 
             drdNewID = SqlHelper.ExecuteReader(_strConnectionString, CommandType.Text, strSQL)
 
             If drdNewID.Read Then
                 intID = CInt(drdNewID("CallActionID"))
-                intID += 1
             End If
 
             drdNewID.Close()
             drdNewID = Nothing
-
-            strSQL = "UPDATE tbl_Counters SET CallActionID = " & CStr(intID) & " Where RecID=1"
-
-            intUpdated = SqlHelper.ExecuteNonQuery(_strConnectionString, CommandType.Text, strSQL)
         End If
 
         dbs = Nothing

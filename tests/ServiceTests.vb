@@ -45,6 +45,11 @@ Public Class ServiceTests
         Dim intCallActionID As Integer = Counter("CallActionID") + 1
         Assert.Equal(intCallActionID, oSystemTools.Get_NewCallAction())
         Assert.Equal(intCallActionID, Counter("CallActionID"))
+
+        Dim objCallIDs As New Concurrent.ConcurrentBag(Of Integer)
+        Threading.Tasks.Parallel.For(0, 40, Sub(i) objCallIDs.Add(oSystemTools.Get_NewCall()))
+        Assert.Equal(40, objCallIDs.Distinct().Count())
+        Assert.Equal(intCallID + 40, Counter("CallID"))
     End Sub
 
     <Fact>

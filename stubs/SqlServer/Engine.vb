@@ -511,7 +511,7 @@ Namespace SqlServerStandIn
 #End Region
 
 #Region "Translation"
-        ' dbo. and db.dbo. qualifiers, @@IDENTITY, date literals, TOP 100 PERCENT, nested joins.
+        ' dbo. and db.dbo. qualifiers, @@IDENTITY, date literals, TOP 100 PERCENT, OUTPUT, nested joins.
         Private Function Rewrite(ByVal lst As List(Of Tok), ByVal ctx As SessionContext, ByVal lstAttach As List(Of String)) As List(Of Tok)
             Dim o As New List(Of Tok)
             Dim dat As DateTime
@@ -545,7 +545,18 @@ Namespace SqlServerStandIn
                 End If
                 i += 1
             Loop
-            Return FixJoins(FixTop(o))
+            Return FixJoins(FixTop(FixOutput(o)))
+        End Function
+
+        ' UPDATE .. SET .. OUTPUT INSERTED.col WHERE ..: the column moves to the end as RETURNING col.
+        Private Shared Function FixOutput(ByVal lst As List(Of Tok)) As List(Of Tok)
+            Dim i As Integer = lst.FindIndex(Function(x) x.IsWord("OUTPUT"))
+            If i < 0 OrElse i + 3 >= lst.Count OrElse Not lst(i + 1).IsWord("INSERTED") Then Return lst
+            Dim tkColumn As Tok = lst(i + 3)
+            lst.RemoveRange(i, 4)
+            lst.Add(New Tok(TokKind.Raw, "RETURNING"))
+            lst.Add(tkColumn)
+            Return lst
         End Function
 
         ' TOP 100 PERCENT (all rows) goes.
@@ -683,7 +694,7 @@ Namespace SqlServerStandIn
                 ' SET options (NOCOUNT, FMTONLY, ...) are accepted and ignored.
             ElseIf t0.IsWord("SELECT") AndAlso t1.Kind = TokKind.Var AndAlso lst.Count > 3 AndAlso lst(2).IsOp("=") Then
                 AssignSelect(ctx, lst, dicVars)
-            ElseIf t0.IsWord("SELECT") Then
+            ElseIf t0.IsWord("SELECT") OrElse (t0.IsWord("UPDATE") AndAlso lst.Exists(Function(x) x.IsWord("OUTPUT"))) Then
                 r = Query(ctx, lst, dicVars)
             ElseIf t0.IsWord("INSERT", "UPDATE", "DELETE") Then
                 Using cmd As SqliteCommand = Prepare(ctx, lst, dicVars)
