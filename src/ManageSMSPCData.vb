@@ -459,7 +459,7 @@ Public Class ManageSMSPCData
     ''' <summary>
     ''' Order matters. The copy package must succeed before any comparison, the first pass adds and
     ''' relinks, the reloaded list drives the vanished-PC pass, and the commit package runs last.
-    ''' The return value is False on every path shown.
+    ''' Returns True when both packages succeed, and False when either fails.
     ''' </summary>
     Public Function SynchronisePCs() As Boolean
 
@@ -628,10 +628,12 @@ Public Class ManageSMSPCData
                         ' The serial lookup ignores asset type, so an asset already moved to type
                         ' 27 is found here and set back to type 24 below. An empty serial is never
                         ' looked up, so such a PC is always added as new. blnSerialNumberMatch
-                        ' stays True when no asset has this serial and becomes False when one
-                        ' does.
+                        ' stays True when no asset has this serial, or when the SMS PC of the
+                        ' asset that has it is still in SMS (two PCs share the serial), and
+                        ' becomes False otherwise.
                         intAssetID = ExistsInIxvadorAssetsBySerialNumber(strSerialNumber)
-                        If intAssetID <> -99 Then
+                        objDataRows = objIxvadorAssets.Tables(0).Select("AssetID = " & intAssetID.ToString & " AND SMSID > 0")
+                        If intAssetID <> -99 AndAlso (objDataRows.Length = 0 OrElse objComputers.Tables(0).Select("MachineID = " & objDataRows(0)("SMSID").ToString).Length = 0) Then
                             'An itinerant PC has been re-imaged and thus given a new Unique SMS ID.
                             blnSerialNumberMatch = False
                         End If
@@ -836,7 +838,7 @@ Public Class ManageSMSPCData
         Else
             objZenleVioSystemTools = Nothing
             Logging.WriteToLogFile(strDebugLogFileName, Now & ">> PC Synchronisation Complete")
-            Return blnErrorOccurred
+            Return Not blnErrorOccurred
         End If
 
     End Function

@@ -398,9 +398,9 @@ Public Class ManageSMSSoftware
 
         Logging.WriteToLogFile(strDebugLogFileName, Now & ">> About To Update SMSID")
         Try
-            ' The timestamp uses a 12-hour clock with an AM/PM marker, for example "2001/02/03
-            ' 04:05:06 PM".
-            strSQL = "UPDATE tbl_IxvadorAssets SET SMSID = " & intSMSID.ToString & ", LastUpdated = '" & Format(Now, "yyyy/MM/dd hh:mm:ss tt") & "' WHERE SMSID = " & intOldSMSID.ToString & " AND AssetTypeID = 26"
+            ' The timestamp uses the sortable "s" format with a 24-hour clock, for example
+            ' "2001-02-03T16:05:06", whatever the culture.
+            strSQL = "UPDATE tbl_IxvadorAssets SET SMSID = " & intSMSID.ToString & ", LastUpdated = '" & Format(Now, "s") & "' WHERE SMSID = " & intOldSMSID.ToString & " AND AssetTypeID = 26"
             intReturn = SqlHelper.ExecuteNonQuery(strIxvadorAssetsConnectionString, CommandType.Text, strSQL)
 
             strSQL = "UPDATE SoftwareProduct SET ProductId = " & intSMSID.ToString & " WHERE ProductId = " & intOldSMSID.ToString
@@ -457,7 +457,7 @@ Public Class ManageSMSSoftware
     ''' One full synchronisation run. The order of the steps matters. Import package, then
     ''' new-product detection, then per-product licence counts, then added/removed reports, then
     ''' the commit package, then software group licence totals. A failure in either package is
-    ''' logged, and every later step is skipped.
+    ''' logged, every later step is skipped and False is returned; a complete run returns True.
     ''' </summary>
     Public Function SynchroniseSoftware() As Boolean
 
@@ -854,6 +854,7 @@ Public Class ManageSMSSoftware
                 dstIxvadorAssetException = Nothing
                 ' Written only when both packages succeeded.
                 Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Software Synchronisation Complete")
+                blnReturn = True
                 Return blnReturn
             End If
         End If

@@ -64,17 +64,22 @@ Public Class SyncPCTests
             oStandIns.Execute("INSERT INTO SoftwareInventory (ClientId, ProductId, FileId) VALUES (2, 101, 1001)")
             EnableExceptions(oStandIns, 1, 2, 3, 4, 5)
 
-            ' PC 2 is re-imaged, so SMS knows it as MachineID 12; PC 4 leaves SMS.
+            ' PC 2 is re-imaged, so SMS knows it as MachineID 12; PC 4 leaves SMS; PC 13 has PC 1's
+            ' serial number while PC 1 stays in SMS.
             For Each strTable As String In New String() {"Computer_System_DATA", "System_Enclosure_DATA", "Network_DATA", "PC_Memory_DATA"}
                 oStandIns.Execute("UPDATE " & strTable & " SET MachineID = 12 WHERE MachineID = 2", "SMS")
                 oStandIns.Execute("DELETE FROM " & strTable & " WHERE MachineID = 4", "SMS")
             Next
+            oStandIns.Execute("INSERT INTO Computer_System_DATA (MachineID, InstanceKey, Name0, Domain0, Manufacturer00, Model0, UserName0, SystemType0) VALUES (13, 1, 'PC-NEW13', 'ACME', 'Dell Inc.', 'OptiPlex 745', 'ACME\adoe', 'X86-based PC')", "SMS")
+            oStandIns.Execute("INSERT INTO System_Enclosure_DATA (MachineID, InstanceKey, Tag00, SerialNumber00, Manufacturer00, ChassisTypes00) VALUES (13, 1, 'System Enclosure 0', 'DL7X2K1', 'Dell Inc.', '6')", "SMS")
+            Dim strSmithAssetID As String = Rows(oStandIns, "SELECT AssetID FROM tbl_IxvadorAssets WHERE SMSID = 1")(0)
             oSync.SynchronisePCs()
 
-            Assert.Equal(New String() {"1|24", "3|24", "4|27", "12|24"}, Rows(oStandIns, "SELECT SMSID, AssetTypeID FROM tbl_IxvadorAssets ORDER BY SMSID"))
+            Assert.Equal(New String() {"1|24", "3|24", "4|27", "12|24", "13|24"}, Rows(oStandIns, "SELECT SMSID, AssetTypeID FROM tbl_IxvadorAssets ORDER BY SMSID"))
             Assert.Equal(strAssetID, Rows(oStandIns, "SELECT AssetID FROM tbl_IxvadorAssets WHERE SMSID = 12")(0))
+            Assert.Equal(strSmithAssetID, Rows(oStandIns, "SELECT AssetID FROM tbl_IxvadorAssets WHERE SMSID = 1")(0))
             Assert.Equal(New String() {"12"}, Rows(oStandIns, "SELECT ClientId FROM SoftwareInventory"))
-            Assert.Equal(New String() {"Exception 3: PC-LAB04"}, CallSubjects(oStandIns))
+            Assert.Equal(New String() {"Exception 1: PC-NEW13", "Exception 3: PC-LAB04"}, CallSubjects(oStandIns))
         End Using
     End Sub
 
@@ -98,11 +103,11 @@ Public Class SyncPCTests
     Public Sub SyncChangesNothingWhenTheCopyPackageFails()
         Using oStandIns As New StandIns
             Dim oSync As ManageSMSPCData = NewPCSync(oStandIns)
-            oSync.SynchronisePCs()
+            Assert.True(oSync.SynchronisePCs())
             oStandIns.Execute("INSERT INTO dts_PackageSteps (PackageName, StepNo, StepName, StepSQL) VALUES ('PC_Data_SMS_To_IxvadorAssets', 9, 'Broken step', 'DELETE FROM SMS.dbo.NoSuchTable')", "msdb")
             oStandIns.Execute("DELETE FROM Computer_System_DATA", "SMS")
 
-            oSync.SynchronisePCs()
+            Assert.False(oSync.SynchronisePCs())
 
             Assert.Equal(New String() {"1|24", "2|24", "3|24", "4|24"}, Rows(oStandIns, "SELECT SMSID, AssetTypeID FROM tbl_IxvadorAssets ORDER BY SMSID"))
             Assert.Contains(">> DTS Package Failed: PC_Data_SMS_To_IxvadorAssets" & vbCrLf & "Step [Clear Computer_System_TMP]  succeeded", File.ReadAllText(oSync.DebugLogFileName))

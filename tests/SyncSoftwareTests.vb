@@ -33,7 +33,7 @@ Public Class SyncSoftwareTests
             EnableExceptions(oStandIns, 6)
             Dim oSync As ManageSMSSoftware = NewSoftwareSync(oStandIns)
 
-            oSync.SynchroniseSoftware()
+            Assert.True(oSync.SynchroniseSoftware())
             Assert.Equal(New String() {"Exception 6: Adobe Reader (7.0.5)", "Exception 6: Microsoft Office Professional Edition 2003 (11.0.5614.0)", _
                                        "Exception 6: Mozilla Firefox (1.5.0.1)", "Exception 6: Symantec AntiVirus (10.0.2.2000)"}, CallSubjects(oStandIns))
             Dim strFirefox As String = Rows(oStandIns, "SELECT AssetID FROM tbl_IxvadorAssets WHERE SMSID = 103")(0)
