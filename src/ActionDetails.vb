@@ -111,9 +111,9 @@ Public Class ActionDetails
 
         Dim strColumns, strValues, strSQL As String
 
-        ' When PerformedOn is not a readable date, it falls back to now. "hh" is a 12-hour clock,
-        ' so the "tt" AM/PM designator is what tells the two halves of the day apart.
-        If Not IsDate(strPerformedOn) Then strPerformedOn = Format(Now(), "yyyy/MM/dd hh:mm:ss tt")
+        ' When PerformedOn is not a readable date, it falls back to now, in the sortable "s"
+        ' format (yyyy-MM-ddTHH:mm:ss), which reads the same whatever the culture.
+        If Not IsDate(strPerformedOn) Then strPerformedOn = Format(Now(), "s")
 
         ' This column order must match the value order in strValues below.
         strColumns = "(ActionCount, CallID, LinkID, SiteID, ActionID, " _
@@ -152,7 +152,7 @@ Public Class ActionDetails
         ' Nothing is mapped to an empty string because a parameter whose value is Nothing is
         ' treated as not supplied, and the insert would then fail.
         intRowsAffected = SqlHelper.ExecuteNonQuery(_strConnectionString, CommandType.Text, strSQL, _
-                                                    New SqlParameter("@ActionDate", Format(Now(), "yyyy/MM/dd hh:mm:ss tt")), _
+                                                    New SqlParameter("@ActionDate", Format(Now(), "s")), _
                                                     New SqlParameter("@Description", If(strActionDesc, String.Empty)), _
                                                     New SqlParameter("@MailFrom", If(strMailFrom, String.Empty)), _
                                                     New SqlParameter("@MailTo", If(strMailTo, String.Empty)), _

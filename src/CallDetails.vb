@@ -881,6 +881,11 @@ Public Class CallDetails
                 strHDUserFirstName = "" & objDataReader("HDFirstName")
                 strHDUserLastName = "" & objDataReader("HDLastName")
                 strHDUserFullName = strHDUserFirstName & " " & strHDUserLastName
+            Else
+                intHDUserID = 0
+                strHDUserFirstName = ""
+                strHDUserLastName = ""
+                strHDUserFullName = ""
             End If
             'datetime
             If Not IsDBNull(objDataReader("DateEntered")) Then
@@ -1163,16 +1168,16 @@ Public Class CallDetails
             'prepare the values
             strValues = "(" & intCallID.ToString & ", " & intCallPID.ToString & ", " & _
             intSiteID.ToString & ", " & intSysReplicationValue.ToString & ", " & HDUserID.ToString & ", " & _
-            "'" & Format(Now, "yyyy/MM/dd hh:mm:ss tt") & "', '" & Format(Now, "yyyy/MM/dd hh:mm:ss tt") & "', "
+            "'" & Format(Now, "s") & "', '" & Format(Now, "s") & "', "
             If Format(datClosed, "yyyy-MM-dd") = "0001-01-01" Then
                 strValues = strValues & "NULL, "
             Else
-                strValues = strValues & "'" & Format(datClosed, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strValues = strValues & "'" & Format(datClosed, "s") & "', "
             End If
             If Format(datPerformedOn, "yyyy-MM-dd") = "0001-01-01" Then
                 strValues = strValues & "NULL, "
             Else
-                strValues = strValues & "'" & Format(datPerformedOn, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strValues = strValues & "'" & Format(datPerformedOn, "s") & "', "
             End If
 
             strValues = strValues & intResUserID.ToString & ", " & intElapsedTime.ToString & ", " & _
@@ -1186,12 +1191,12 @@ Public Class CallDetails
             If Format(datDueDate, "yyyy-MM-dd") = "0001-01-01" Then
                 strValues = strValues & "NULL, "
             Else
-                strValues = strValues & "'" & Format(datDueDate, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strValues = strValues & "'" & Format(datDueDate, "s") & "', "
             End If
             If Format(datEstSolDate, "yyyy-MM-dd") = "0001-01-01" Then
                 strValues = strValues & "NULL, "
             Else
-                strValues = strValues & "'" & Format(datEstSolDate, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strValues = strValues & "'" & Format(datEstSolDate, "s") & "', "
             End If
             strValues = strValues & intQueueID.ToString & ", " & _
             intSkillGroupID.ToString & ", " & intUserID.ToString & ", " & _
@@ -1244,7 +1249,7 @@ Public Class CallDetails
             'Call exists, update
             strSQL = "UPDATE tbl_Calls " & _
             "Set SysReplication = " & intSysReplicationValue.ToString & ", " & _
-            "LastUpdated = '" & Format(Now, "yyyy/MM/dd hh:mm:ss tt") & "', " & _
+            "LastUpdated = '" & Format(Now, "s") & "', " & _
             "CallType = " & intCallTypeID.ToString & ", " & _
             "ReceivedBy = " & intReceivedByID.ToString & ", " & _
             "Subject = '" & Replace(strProblem, "'", "''") & "', " & _
@@ -1257,12 +1262,12 @@ Public Class CallDetails
             If Format(datDueDate, "yyyy-MM-dd") = "0001-01-01" Then
                 strSQL = strSQL & "DueDate = NULL, "
             Else
-                strSQL = strSQL & "DueDate = '" & Format(datDueDate, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strSQL = strSQL & "DueDate = '" & Format(datDueDate, "s") & "', "
             End If
             If Format(datEstSolDate, "yyyy-MM-dd") = "0001-01-01" Then
                 strSQL = strSQL & "EstSolDate = NULL, "
             Else
-                strSQL = strSQL & "EstSolDate = '" & Format(datEstSolDate, "yyyy/MM/dd hh:mm:ss tt") & "', "
+                strSQL = strSQL & "EstSolDate = '" & Format(datEstSolDate, "s") & "', "
             End If
             strSQL = strSQL & "QueueID = " & intQueueID.ToString & ", " & _
             "GroupID = " & intSkillGroupID.ToString & ", " & _
@@ -1307,7 +1312,7 @@ Public Class CallDetails
 
             strValues = "(" & intCallID.ToString & ", " & intSiteID.ToString & ", " & _
             "NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, " & _
-            intSysReplication.ToString & ")"
+            intSysReplicationValue.ToString & ")"
 
             strSQL = "INSERT INTO tbl_CallEscalations " & strFields & " VALUES " & strValues
             intRecordsAffected = 0

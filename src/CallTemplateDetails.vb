@@ -741,13 +741,12 @@ Public Class CallTemplateDetails
             ' SolutionTypeID are written as the literal 1, so the HDUserID and SolutionTypeID
             ' properties are not stored on insert. Each text value has its single quotes
             ' doubled, for example it's becomes it''s, so the text stays inside its SQL
-            ' literal. Numbers are written unquoted through ToString. In the date format, hh
-            ' is the 12-hour clock and tt adds the AM/PM marker; for example, five past two in
-            ' the afternoon is written as 02:05:00 PM. Without tt, afternoon times would read
-            ' as morning.
+            ' literal. Numbers are written unquoted through ToString. Dates use the sortable
+            ' "s" format with the 24-hour clock; for example, five past two in the afternoon
+            ' is written as 2024-03-07T14:05:00, whatever the culture.
             strSQL = "INSERT INTO tbl_CallTemplates " & strSQLAdd & " VALUES (" & _
                 "'" & Replace(strTemplateName, "'", "''") & "', 1, " & _
-                "'" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', " & _
+                "'" & Format(Now(), "s") & "', '" & Format(Now(), "s") & "', " & _
                 intCallTypeID.ToString & ", " & intReceivedByID.ToString & ", 1, '" & Replace(strProblem, "'", "''") & "', '" & Replace(strDescription, "'", "''") & "', 1, '" & Replace(strSolution, "'", "''") & "', " & _
                 intPriorityID.ToString & ", " & intKey1.ToString & ", " & intKey2.ToString & ", " & intKey3.ToString & ", " & _
                 intQueueID.ToString & ", " & intSkillGroupID.ToString & ", " & intUserID.ToString & ", " & _
@@ -784,7 +783,7 @@ Public Class CallTemplateDetails
             ' for updating
             strSQL = "UPDATE tbl_CallTemplates Set " & _
                 "TemplateName = '" & Replace(strTemplateName, "'", "''") & "', " & _
-                "LastUpdated = '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', " & _
+                "LastUpdated = '" & Format(Now(), "s") & "', " & _
                 "CallType = " & intCallTypeID.ToString & ", " & _
                 "ReceivedBy = " & intReceivedByID.ToString & ", " & _
                 "Subject = '" & Replace(strProblem, "'", "''") & "', " & _

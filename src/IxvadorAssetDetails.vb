@@ -1138,8 +1138,8 @@ Public Class IxvadorAssetDetails
 			strSurname = "" & rdrDataReader("Surname")
 			strKnownAs = "" & rdrDataReader("KnownAs")
 						
-			' Title and FirstName are joined by one space only when both are non-empty. Title "Mr"
-			' with an empty FirstName gives "Mr".
+			' Title, FirstName, MiddleName and Surname are joined by one space only between
+			' non-empty parts. Title "Mr" with an empty FirstName gives "Mr", a Surname alone "Doe".
 			strFullName = ""
 			If strTitle <> "" Then
 				strFullName = strTitle
@@ -1152,14 +1152,14 @@ Public Class IxvadorAssetDetails
 				End If
 			End If
 			If strMiddleName <> "" Then
-				If strMiddleName <> "" Then
+				If strFullName <> "" Then
 					strFullName = strFullName & " " & strMiddleName
 				Else
 					strFullName = strMiddleName
 				End If
 			End If
 			If strSurname <> "" Then	
-				If strSurname <> "" Then
+				If strFullName <> "" Then
 					strFullName = strFullName & " " & strSurname
 				Else
 					strFullName = strSurname
@@ -1206,10 +1206,10 @@ Public Class IxvadorAssetDetails
 		Dim intRowsAffected As Integer
 		Dim strSQL As String	
 	
-		' LastUpdated is local Now() formatted as yyyy/MM/dd HH:mm:ss, the same text format the
-		' other writes use.
+		' LastUpdated is local Now() in the culture-independent sortable format (yyyy-MM-ddTHH:mm:ss),
+		' the same text format the other writes use.
 		strSQL = "UPDATE tbl_IxvadorAssets SET SMSID = " & intNewSMSID.ToString & _
-		", LastUpdated = '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & _
+		", LastUpdated = '" & Format(Now(), "s") & _
 		"' WHERE AssetID = " & intAssetID.ToString()
 		intRowsAffected = SqlHelper.ExecuteNonQuery(strConnectionString, CommandType.Text, strSQL)
 		
@@ -1280,8 +1280,8 @@ Public Class IxvadorAssetDetails
 			' it's becomes 'it''s'.
 			strSQLValues = "(" & intAssetID.ToString & ", " & intAssetPID.ToString & ", " & intSMSID.ToString & ", " & _
 			intSiteID.ToString & ", " & _
-			"'" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & "', '" & _
-			Format(Now(), "yyyy/MM/dd HH:mm:ss") & "', '" & _
+			"'" & Format(Now(), "s") & "', '" & _
+			Format(Now(), "s") & "', '" & _
 			Replace(strAssetDisplayID, "'", "''") & "', '" & _
 			Replace(strAssetTag, "'", "''") & "', " & _
 			intAssetTypeID.ToString & ", " & intAssetManufacturerID.ToString & ", " & _
@@ -1301,11 +1301,11 @@ Public Class IxvadorAssetDetails
 			strSQLValues = strSQLValues & "'" & Replace(strComputerName, "'", "''") & "', "
 				
 			' Only the date part is compared, so Date.MinValue with any time is written as NULL.
-			' Every other date is written with its time as yyyy/MM/dd HH:mm:ss.
+			' Every other date is written with its time as yyyy-MM-ddTHH:mm:ss.
 			If Format(datPurchaseDate, "yyyy-MM-dd") = "0001-01-01" Then
 				strSQLValues = strSQLValues & "NULL, "
 			Else
-				strSQLValues = strSQLValues & "'" & Format(datPurchaseDate, "yyyy/MM/dd HH:mm:ss") & "', "
+				strSQLValues = strSQLValues & "'" & Format(datPurchaseDate, "s") & "', "
 			End If
 										
 			strSQLValues = strSQLValues & decPurchasePrice.ToString & ", " & _
@@ -1316,7 +1316,7 @@ Public Class IxvadorAssetDetails
 			If Format(datSaleDate, "yyyy-MM-dd") = "0001-01-01" Then
 				strSQLValues = strSQLValues & "NULL, "
 			Else
-				strSQLValues = strSQLValues & "'" & Format(datSaleDate, "yyyy/MM/dd HH:mm:ss") & "', "
+				strSQLValues = strSQLValues & "'" & Format(datSaleDate, "s") & "', "
 			End If
 			
 			strSQLValues = strSQLValues & decSalePrice.ToString & ", " & _
@@ -1335,13 +1335,13 @@ Public Class IxvadorAssetDetails
 			If Format(datWarrantyStartDate, "yyyy-MM-dd") = "0001-01-01" Then
 				strSQLValues = strSQLValues & "NULL, "
 			Else
-				strSQLValues = strSQLValues & "'" & Format(datWarrantyStartDate, "yyyy/MM/dd HH:mm:ss") & "', "
+				strSQLValues = strSQLValues & "'" & Format(datWarrantyStartDate, "s") & "', "
 			End If
 			
 			If Format(datWarrantyExpiryDate, "yyyy-MM-dd") = "0001-01-01" Then
 				strSQLValues = strSQLValues & "NULL, "
 			Else
-				strSQLValues = strSQLValues & "'" & Format(datWarrantyExpiryDate, "yyyy/MM/dd HH:mm:ss") & "', "
+				strSQLValues = strSQLValues & "'" & Format(datWarrantyExpiryDate, "s") & "', "
 			End If
 			
 			strSQLValues = strSQLValues & intWarrantyTypeID.ToString & ", " & _
@@ -1352,13 +1352,13 @@ Public Class IxvadorAssetDetails
 			If Format(datLeaseStartDate, "yyyy-MM-dd") = "0001-01-01" Then
 				strSQLValues = strSQLValues & "NULL, "
 			Else
-				strSQLValues = strSQLValues & "'" & Format(datLeaseStartDate, "yyyy/MM/dd HH:mm:ss") & "', "
+				strSQLValues = strSQLValues & "'" & Format(datLeaseStartDate, "s") & "', "
 			End If
 			
 			If Format(datLeaseExpiryDate, "yyyy-MM-dd") = "0001-01-01" Then
 				strSQLValues = strSQLValues & "NULL, "
 			Else
-				strSQLValues = strSQLValues & "'" & Format(datLeaseExpiryDate, "yyyy/MM/dd HH:mm:ss") & "', "
+				strSQLValues = strSQLValues & "'" & Format(datLeaseExpiryDate, "s") & "', "
 			End If
 			
 			strSQLValues = strSQLValues & intCompanyID.ToString & ", " & intContactID.ToString & ", " & _
@@ -1393,7 +1393,7 @@ Public Class IxvadorAssetDetails
 			strSQL = "UPDATE tbl_IxvadorAssets Set " & _
 			"AssetPID = " & intAssetPID.ToString & ", " & _
 			"SMSID = " & intSMSID.ToString & ", " & _
-			"LastUpdated = '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & "', " & _
+			"LastUpdated = '" & Format(Now(), "s") & "', " & _
 			"AssetDisplayID = '" & Replace(strAssetDisplayID, "'", "''") & "', " & _
 			"AssetTag = '" & Replace(strAssetTag, "'", "''") & "', " & _
 			"AssetTypeID = " & intAssetTypeID.ToString & ", " & _
@@ -1417,7 +1417,7 @@ Public Class IxvadorAssetDetails
 				If Format(datPurchaseDate, "yyyy-MM-dd") = "0001-01-01" Then
 					strSQL = strSQL & "PurchaseDate = NULL, "
 				Else
-					strSQL = strSQL & "PurchaseDate = '" & Format(datPurchaseDate, "yyyy/MM/dd HH:mm:ss") & "', "
+					strSQL = strSQL & "PurchaseDate = '" & Format(datPurchaseDate, "s") & "', "
 				End If
 			strSQL = strSQL & "PurchasePrice = " & decPurchasePrice.ToString & ", " & _
 			"PurchaseInvoice = '" & Replace(strPurchaseInvoice, "'", "''") & "', " & _
@@ -1426,7 +1426,7 @@ Public Class IxvadorAssetDetails
 				If Format(datSaleDate, "yyyy-MM-dd") = "0001-01-01" Then
 					strSQL = strSQL & "SaleDate = NULL, "
 				Else
-					strSQL = strSQL & "SaleDate = '" & Format(datSaleDate, "yyyy/MM/dd HH:mm:ss") & "', "
+					strSQL = strSQL & "SaleDate = '" & Format(datSaleDate, "s") & "', "
 				End If
 			strSQL = strSQL & "SalePrice = " & decSalePrice.ToString & ", " & _
 			"SaleInvoice = '" & Replace(strSaleInvoice, "'", "''") & "', " & _
@@ -1443,22 +1443,22 @@ Public Class IxvadorAssetDetails
 				If Format(datWarrantyStartDate, "yyyy-MM-dd") = "0001-01-01" Then
 					strSQL = strSQL & "WarrantyStartDate = NULL, "
 				Else
-					strSQL = strSQL & "WarrantyStartDate = '" & Format(datWarrantyStartDate, "yyyy/MM/dd HH:mm:ss") & "', "
+					strSQL = strSQL & "WarrantyStartDate = '" & Format(datWarrantyStartDate, "s") & "', "
 				End If
 				If Format(datWarrantyExpiryDate, "yyyy-MM-dd") = "0001-01-01" Then
 					strSQL = strSQL & "WarrantyExpiryDate = NULL, "
 				Else
-					strSQL = strSQL & "WarrantyExpiryDate = '" & Format(datWarrantyExpiryDate, "yyyy/MM/dd HH:mm:ss") & "', "
+					strSQL = strSQL & "WarrantyExpiryDate = '" & Format(datWarrantyExpiryDate, "s") & "', "
 				End If
 				If Format(datLeaseStartDate, "yyyy-MM-dd") = "0001-01-01" Then
 					strSQL = strSQL & "LeaseStartDate = NULL, "
 				Else
-					strSQL = strSQL & "LeaseStartDate = '" & Format(datLeaseStartDate, "yyyy/MM/dd HH:mm:ss") & "', "
+					strSQL = strSQL & "LeaseStartDate = '" & Format(datLeaseStartDate, "s") & "', "
 				End If
 				If Format(datLeaseExpiryDate, "yyyy-MM-dd") = "0001-01-01" Then
 					strSQL = strSQL & "LeaseExpiryDate = NULL, "
 				Else
-					strSQL = strSQL & "LeaseExpiryDate = '" & Format(datLeaseExpiryDate, "yyyy/MM/dd HH:mm:ss") & "', "
+					strSQL = strSQL & "LeaseExpiryDate = '" & Format(datLeaseExpiryDate, "s") & "', "
 				End If
 			strSQL = strSQL & "WarrantyTypeID = " & intWarrantyTypeID.ToString & ", " & _
 			"WarrantyDetails = '" & Replace(strWarrantyDetails, "'", "''") & "', " & _

@@ -148,12 +148,12 @@ Public Class IxvadorAsset_AuditLog
         intSiteCode = CInt(2 ^ intSiteID)
 
         strInsertFields = "(AssetActionCount, AssetID, SiteID, ActionID, ActionDate, LoggedByID, Description, SysReplication)"
-        ' ActionDate is this machine's local time, written as a quoted literal. In a .NET
-        ' format pattern, "/" stands for the current culture's date separator. The description
-        ' alone is sent as a parameter.
+        ' ActionDate is this machine's local time, written as a quoted literal in the sortable
+        ' "s" format, which is the same in every culture. The description alone is sent as a
+        ' parameter.
         strQuery1 = "(" & intAssetActionCount.ToString() & ", " & intAssetID.ToString() _
                     & ", " & intSiteID.ToString() & ", " & intActionID.ToString() _
-                    & ", '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & "', " _
+                    & ", '" & Format(Now(), "s") & "', " _
                     & intLoggedByID.ToString() & ", @Description" _
                     & ", " & intSiteCode.ToString() & ")"
         strQuery2 = "INSERT INTO tbl_IxvadorAssetAuditLog " & _
@@ -218,11 +218,12 @@ Public Class IxvadorAsset_AuditLog
                 _strActionDate = objFormat.DisplayFormat(CDate(objRs.Item("ActionDate")))
             End If
             _intLoggedByID = CInt(objRs.Item("LoggedByID"))
-            ' These columns come back NULL when no tbl_Users row matches LoggedByID. The ""
-            ' prefix turns them into empty strings.
+            ' These columns come back NULL when no tbl_Users row matches LoggedByID, and
+            ' ActionName when no action matches ActionID. The "" prefix turns them into empty
+            ' strings.
             _strLoggedByFirstName = "" & objRs.Item("FirstName")
             _strLoggedByLastName = "" & objRs.Item("LastName")
-            _strActionName = CStr(objRs.Item("ActionName"))
+            _strActionName = "" & objRs.Item("ActionName")
             _strDescription = "" & objRs.Item("Description")
         End If
         objRs.Close()

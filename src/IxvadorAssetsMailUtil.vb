@@ -74,11 +74,9 @@ Public Class IxvadorAssetsMailUtil
         strMailText = Replace(strMailText, "[KEY1]", oCallDetails.Key1Text, , , CompareMethod.Text)
         strMailText = Replace(strMailText, "[KEY2]", oCallDetails.Key2Text, , , CompareMethod.Text)
         strMailText = Replace(strMailText, "[KEY3]", oCallDetails.Key3Text, , , CompareMethod.Text)
-        ' The tag is blanked only when DisplayFormat returns exactly this text for the unset date.
-        ' Any other rendering of it, for example in a different regional format, is inserted as
-        ' is.
+        ' The tag is blanked when the date is unset (Date.MinValue), in any culture.
         Dim strDate As String = oDateFormat.DisplayFormat(oCallDetails.DueDate)
-        If strDate = "01/01/0001 12:00:00 AM" Then
+        If oCallDetails.DueDate = Nothing Then
             strMailText = Replace(strMailText, "[DUEDATE]", "", , , CompareMethod.Text)
         Else
             strMailText = Replace(strMailText, "[DUEDATE]", oDateFormat.DisplayFormat(oCallDetails.DueDate), , , CompareMethod.Text)
@@ -86,7 +84,7 @@ Public Class IxvadorAssetsMailUtil
 
         ' The same rule as the due date applies to the estimated solution date.
         strDate = oDateFormat.DisplayFormat(oCallDetails.EstSolDate)
-        If strDate = "01/01/0001 12:00:00 AM" Then
+        If oCallDetails.EstSolDate = Nothing Then
             strMailText = Replace(strMailText, "[ESTSOLDATE]", "", , , CompareMethod.Text)
         Else
             strMailText = Replace(strMailText, "[ESTSOLDATE]", oDateFormat.DisplayFormat(oCallDetails.EstSolDate), , , CompareMethod.Text)

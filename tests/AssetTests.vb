@@ -118,6 +118,8 @@ Public Class AssetTests
         oNew.GenerateAuditLogs(oNew, oNew, oAuditLog, 1, 2, New Hashtable)
         Assert.Equal(3, CInt(_oStandIns.Scalar("SELECT COUNT(*) FROM tbl_IxvadorAssetAuditLog WHERE AssetID = 7003")))
         Assert.False(oAuditLog.Get_AuditLogDetails(intFirst + 100))
+        Assert.True(oAuditLog.Get_AuditLogDetails(oAuditLog.Update_AuditLog(7003, 0, 999, 2, "Unknown action")))
+        Assert.Equal("", oAuditLog.ActionName)
     End Sub
 
     <Fact>

@@ -56,11 +56,45 @@ Public Class HelpDeskTests
         Assert.Equal(New Date(2026, 12, 21, 9, 0, 0), oUpdated.DueDate)
         Assert.Equal(1, CInt(_oStandIns.Scalar("SELECT COUNT(*) FROM tbl_Calls WHERE CallID = 5001")))
         Assert.Equal(1, CInt(_oStandIns.Scalar("SELECT COUNT(*) FROM tbl_CallEscalations WHERE CallID = 5001")))
+        Assert.Equal(2, CInt(_oStandIns.Scalar("SELECT SysReplication FROM tbl_CallEscalations WHERE CallID = 5001")))
 
         oUpdated.Clear()
         Assert.Equal(0, oUpdated.CallID)
         Assert.Equal("", oUpdated.Problem)
         Assert.False(oUpdated.OpenNotificationOnLog)
+    End Sub
+
+    <Fact>
+    Public Sub StoresDatesUnderACultureWithOtherSeparatorsAndDesignators()
+        Dim objCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("fi-FI")
+        Try
+            Dim oCallDetails As New CallDetails
+            oCallDetails.ConnectionString = _strConnectionString
+            oCallDetails.CallID = 5003
+            oCallDetails.DueDate = New Date(2026, 12, 18, 14, 5, 0)
+            Assert.True(oCallDetails.SetCallDetails())
+            Assert.Equal(New Date(2026, 12, 18, 14, 5, 0), LoadCall(5003).DueDate)
+
+            Dim oMailUtil As New IxvadorAssetsMailUtil
+            oMailUtil.ConnectionString = _strConnectionString
+            Assert.True(oMailUtil.GetCallDetails(5003))
+            Dim oDateFormat As New DateFormat
+            Assert.Equal(oDateFormat.DisplayFormat(New Date(2026, 12, 18, 14, 5, 0)) & "|", oMailUtil.ParseIxvadorAssetsMailText("[DUEDATE]|[ESTSOLDATE]", 0, Nothing))
+
+            Dim oTemplate As New CallTemplateDetails
+            oTemplate.ConnectionString = _strConnectionString
+            oTemplate.TemplateName = "Culture"
+            Dim intTemplateID As Integer = oTemplate.SetCallTemplateDetails()
+            Assert.InRange(CDate(_oStandIns.Scalar("SELECT LastUpdated FROM tbl_CallTemplates WHERE TemplateID = " & intTemplateID.ToString)), Now.AddMinutes(-1), Now)
+
+            Dim oAuditLog As New IxvadorAsset_AuditLog
+            oAuditLog.ConnectionString = _strConnectionString
+            Dim intAssetActionCount As Integer = oAuditLog.Update_AuditLog(5003, 0, 1, 2, "")
+            Assert.InRange(CDate(_oStandIns.Scalar("SELECT ActionDate FROM tbl_IxvadorAssetAuditLog WHERE AssetActionCount = " & intAssetActionCount.ToString)), Now.AddMinutes(-1), Now)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = objCulture
+        End Try
     End Sub
 
     <Fact>
