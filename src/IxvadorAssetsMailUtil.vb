@@ -79,7 +79,7 @@ Public Class IxvadorAssetsMailUtil
         If oCallDetails.DueDate = Nothing Then
             strMailText = Replace(strMailText, "[DUEDATE]", "", , , CompareMethod.Text)
         Else
-            strMailText = Replace(strMailText, "[DUEDATE]", oDateFormat.DisplayFormat(oCallDetails.DueDate), , , CompareMethod.Text)
+            strMailText = Replace(strMailText, "[DUEDATE]", strDate, , , CompareMethod.Text)
         End If
 
         ' The same rule as the due date applies to the estimated solution date.
@@ -87,7 +87,7 @@ Public Class IxvadorAssetsMailUtil
         If oCallDetails.EstSolDate = Nothing Then
             strMailText = Replace(strMailText, "[ESTSOLDATE]", "", , , CompareMethod.Text)
         Else
-            strMailText = Replace(strMailText, "[ESTSOLDATE]", oDateFormat.DisplayFormat(oCallDetails.EstSolDate), , , CompareMethod.Text)
+            strMailText = Replace(strMailText, "[ESTSOLDATE]", strDate, , , CompareMethod.Text)
         End If
         strMailText = Replace(strMailText, "[PRCOMPANY]", oCallDetails.CompanyName, , , CompareMethod.Text)
         strMailText = Replace(strMailText, "[PRFIRSTNAME]", oCallDetails.FirstName, , , CompareMethod.Text)
