@@ -27,7 +27,6 @@ Namespace WebServicesStandIn
         Private strEmployeeFile As String
         Private objListener As HttpListener
         Private objThread As Thread
-        Private objCounterLock As New Object
 
         Public Sub New(ByVal intPort As Integer, ByVal strIxvadorAssetsConnectionString As String, ByVal strEmployeeFile As String)
             Me.intPort = intPort
@@ -105,30 +104,21 @@ Namespace WebServicesStandIn
 
         ''' <summary>
         ''' Issues the next number of a tbl_Counters column (RecID=1): the column holds the last number
-        ''' issued, so it is read, 1 is added, the result is written back and returned.
+        ''' issued, so one statement adds 1 to it and returns the result, as the library's fallback does.
         ''' </summary>
         Private Function Get_NextCounter(ByVal strColumn As String) As Integer
             ' strColumn is one of three fixed names chosen above, never caller text.
-            SyncLock objCounterLock
-                Dim intID As Integer
-                Using objConnection As New SqlConnection(strConnectionString)
-                    objConnection.Open()
-                    Using objCommand As New SqlCommand("SELECT " & strColumn & " FROM tbl_Counters WHERE RecID = @RecID", objConnection)
-                        objCommand.Parameters.AddWithValue("@RecID", 1)
-                        Dim objValue As Object = objCommand.ExecuteScalar()
-                        If objValue Is Nothing OrElse IsDBNull(objValue) Then
-                            Throw New ApplicationException("tbl_Counters has no RecID=1 row with a " & strColumn & " value.")
-                        End If
-                        intID = CInt(objValue) + 1
-                    End Using
-                    Using objCommand As New SqlCommand("UPDATE tbl_Counters SET " & strColumn & " = @NewID WHERE RecID = @RecID", objConnection)
-                        objCommand.Parameters.AddWithValue("@NewID", intID)
-                        objCommand.Parameters.AddWithValue("@RecID", 1)
-                        objCommand.ExecuteNonQuery()
-                    End Using
+            Using objConnection As New SqlConnection(strConnectionString)
+                objConnection.Open()
+                Using objCommand As New SqlCommand("UPDATE tbl_Counters SET " & strColumn & " = " & strColumn & " + 1 OUTPUT INSERTED." & strColumn & " WHERE RecID = @RecID", objConnection)
+                    objCommand.Parameters.AddWithValue("@RecID", 1)
+                    Dim objValue As Object = objCommand.ExecuteScalar()
+                    If objValue Is Nothing OrElse IsDBNull(objValue) Then
+                        Throw New ApplicationException("tbl_Counters has no RecID=1 row with a " & strColumn & " value.")
+                    End If
+                    Return CInt(objValue)
                 End Using
-                Return intID
-            End SyncLock
+            End Using
         End Function
 
         ''' <summary>
