@@ -82,10 +82,7 @@ Public Class HelpDeskTests
             Dim oDateFormat As New DateFormat
             Assert.Equal(oDateFormat.DisplayFormat(New Date(2026, 12, 18, 14, 5, 0)) & "|", oMailUtil.ParseIxvadorAssetsMailText("[DUEDATE]|[ESTSOLDATE]", 0, Nothing))
 
-            Dim oTemplate As New CallTemplateDetails
-            oTemplate.ConnectionString = _strConnectionString
-            oTemplate.TemplateName = "Culture"
-            Dim intTemplateID As Integer = oTemplate.SetCallTemplateDetails()
+            Dim intTemplateID As Integer = NewTemplate(_oStandIns, "Culture", "", 0)
             Assert.InRange(CDate(_oStandIns.Scalar("SELECT LastUpdated FROM tbl_CallTemplates WHERE TemplateID = " & intTemplateID.ToString)), Now.AddMinutes(-1), Now)
 
             Dim oAuditLog As New IxvadorAsset_AuditLog
