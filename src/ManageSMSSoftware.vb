@@ -344,7 +344,7 @@ Public Class ManageSMSSoftware
 
         Dim intAssetManufacturerID As Integer
         Dim intAssetID As Integer = -99
-        Dim strAssetDIsplayID As String = ""
+        Dim strAssetDisplayID As String = ""
         Dim strSQL As String
         Dim dtrDatareader As SqlDataReader
 
@@ -364,13 +364,13 @@ Public Class ManageSMSSoftware
         ' Must build the name exactly as AddSMSSoftwareToIxvadorAssets does, or stored assets
         ' will never match. For example, "Office" with version "11.0" becomes "Office (11.0)".
         If strProductVersion <> "" Then
-            strAssetDIsplayID = strProductName & " (" & strProductVersion & ")"
+            strAssetDisplayID = strProductName & " (" & strProductVersion & ")"
         Else
-            strAssetDIsplayID = strProductName
+            strAssetDisplayID = strProductName
         End If
         strSQL = "SELECT AssetID FROM tbl_IxvadorAssets WHERE AssetDisplayID = @AssetDisplayID AND LocaleID = " & intProductLanguage.ToString & _
                  " AND AssetManufacturerID = " & intAssetManufacturerID.ToString & " AND AssetTypeID = 26"
-        dtrDatareader = SqlHelper.ExecuteReader(strIxvadorAssetsConnectionString, CommandType.Text, strSQL, New SqlParameter("@AssetDisplayID", If(strAssetDIsplayID, "")))
+        dtrDatareader = SqlHelper.ExecuteReader(strIxvadorAssetsConnectionString, CommandType.Text, strSQL, New SqlParameter("@AssetDisplayID", If(strAssetDisplayID, "")))
         If dtrDatareader.Read Then
             If IsDBNull(dtrDatareader("AssetID")) = False Then
                 intAssetID = dtrDatareader("AssetID")
@@ -410,9 +410,9 @@ Public Class ManageSMSSoftware
             intReturn = SqlHelper.ExecuteNonQuery(strIxvadorAssetsConnectionString, CommandType.Text, strSQL)
             blnReturn = True
             Logging.WriteToLogFile(strDebugLogFileName, Now & ">> SMSID Updated")
-        Catch exExpception As Exception
+        Catch exException As Exception
             blnReturn = False
-            Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Failed To Update SMSID: " & exExpception.Source & " - " & exExpception.Message)
+            Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Failed To Update SMSID: " & exException.Source & " - " & exException.Message)
         End Try
 
         Return blnReturn
@@ -497,8 +497,8 @@ Public Class ManageSMSSoftware
         Dim drwSMSID() As DataRow
         Dim drwSMSSoftwareGroup As DataRow
         Dim drwSMSComputerSoftware() As DataRow
-        Dim dstSMSAddedtware As DataSet
-        Dim dstSMSRemovedtware As DataSet
+        Dim dstSMSAddedSoftware As DataSet
+        Dim dstSMSRemovedSoftware As DataSet
         Dim drwSMSAdded() As DataRow
         Dim drwSMSRemoved() As DataRow
         Dim strSoftwareAdded As String
@@ -514,7 +514,7 @@ Public Class ManageSMSSoftware
         Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Software Synchronisation Starting")
 
         'Run DTS Package (Link SMS Software Tables With IxvadorAssets Software Tables Then Run Software Transformations)
-        If objSystemTools.ExecuteDTSPackage("Software_Data_SMS_To_IxvadorAssets", strDTSServer, strDTSUsername, strDTSPassword, 0) = False Then
+        If objSystemTools.ExecuteDTSPackage("Software_Data_SMS_To_IxvadorAssets", strDTSServer, strDTSUsername, strDTSPassword, DTSExecutionMode.Server) = False Then
             strTemp = objSystemTools.DTSErrorMessage
             Logging.WriteToLogFile(strDebugLogFileName, Now & ">> DTS Package Failed: Software_Data_SMS_To_IxvadorAssets" & strTemp)
         Else
@@ -541,17 +541,15 @@ Public Class ManageSMSSoftware
             For i = 0 To dstSMSComputerSoftware.Tables(0).Rows.Count - 1      'Enumerate Records Of Software Product Table (Transformed From SMS Managed Software)
                 intIxvadorAssetExceptionID = 0
                 If IsDBNull(dstSMSComputerSoftware.Tables(0).Rows.Item(i)("ProductID")) = False Then
-                    ' In this loop intProductLanguage holds the ProductID and intSMSID holds
-                    ' the language. The calls below pass them in that order.
-                    intProductLanguage = dstSMSComputerSoftware.Tables(0).Rows.Item(i)("ProductID")
+                    intSMSID = dstSMSComputerSoftware.Tables(0).Rows.Item(i)("ProductID")
                     If IsDBNull(dstSMSComputerSoftware.Tables(0).Rows.Item(i)("CompanyName")) = False Then strCompanyName = dstSMSComputerSoftware.Tables(0).Rows.Item(i)("CompanyName") Else strCompanyName = ""
                     If IsDBNull(dstSMSComputerSoftware.Tables(0).Rows.Item(i)("ProductName")) = False Then strProductName = dstSMSComputerSoftware.Tables(0).Rows.Item(i)("ProductName") Else strProductName = ""
                     If IsDBNull(dstSMSComputerSoftware.Tables(0).Rows.Item(i)("ProductVersion")) = False Then strProductVersion = dstSMSComputerSoftware.Tables(0).Rows.Item(i)("ProductVersion") Else strProductVersion = ""
                     ' A missing language becomes -1. That skips the match by details, so the
                     ' product is treated as new.
-                    If IsDBNull(dstSMSComputerSoftware.Tables(0).Rows.Item(i)("ProductLanguage")) = False Then intSMSID = dstSMSComputerSoftware.Tables(0).Rows.Item(i)("ProductLanguage") Else intSMSID = -1
+                    If IsDBNull(dstSMSComputerSoftware.Tables(0).Rows.Item(i)("ProductLanguage")) = False Then intProductLanguage = dstSMSComputerSoftware.Tables(0).Rows.Item(i)("ProductLanguage") Else intProductLanguage = -1
                     blnFound = False
-                    strSQL = "SMSID = " & intProductLanguage.ToString
+                    strSQL = "SMSID = " & intSMSID.ToString
                     drwSMSID = dstSMSSoftwareGroup.Tables(0).Select(strSQL)         'Comparing PC In IxvadorAssets To SMS_Software_Group Table
                     If drwSMSID.Length <> 0 Then
                         blnFound = True
@@ -565,22 +563,22 @@ Public Class ManageSMSSoftware
                     If blnFound = False Then
                         intAssetID = -99
                         intSMSProductID = -99
-                        If intSMSID <> -1 Then
-                            intAssetID = ExistsInIxvadorAssetsByDetails(strCompanyName, strProductName, strProductVersion, intSMSID)
+                        If intProductLanguage <> -1 Then
+                            intAssetID = ExistsInIxvadorAssetsByDetails(strCompanyName, strProductName, strProductVersion, intProductLanguage)
                             If intAssetID <> -99 Then
                                 intSMSProductID = GetSMSID(intAssetID)
                             End If
                         End If
                         If intAssetID <> -99 Then
-                            Logging.WriteToLogFile(strDebugLogFileName, Now & ">> IxvadorAsset ID: " & intAssetID.ToString & " - SMS Managed Software SMSID (" & intProductLanguage.ToString & ") Changed. About To Determine Previous SMSID")
+                            Logging.WriteToLogFile(strDebugLogFileName, Now & ">> IxvadorAsset ID: " & intAssetID.ToString & " - SMS Managed Software SMSID (" & intSMSID.ToString & ") Changed. About To Determine Previous SMSID")
                             ' An asset matched by details but with no SMSID cannot be
                             ' re-keyed. blnFound stays False and a further asset is added
                             ' below.
                             If intSMSProductID <> -99 Then
-                                Logging.WriteToLogFile(strDebugLogFileName, Now & ">> IxvadorAsset ID: " & intAssetID.ToString & " - SMS Managed Software SMSID Changed From " & intSMSProductID.ToString & " to " & intProductLanguage.ToString)
+                                Logging.WriteToLogFile(strDebugLogFileName, Now & ">> IxvadorAsset ID: " & intAssetID.ToString & " - SMS Managed Software SMSID Changed From " & intSMSProductID.ToString & " to " & intSMSID.ToString)
                                 ' Only a successful re-key counts as found. On failure the
                                 ' product is added as a new asset with a "new" exception.
-                                If UpdateSMSID(intSMSProductID, intProductLanguage) Then
+                                If UpdateSMSID(intSMSProductID, intSMSID) Then
                                     blnFound = True
                                 End If
                             Else
@@ -592,7 +590,7 @@ Public Class ManageSMSSoftware
                         intIxvadorAssetExceptionID = 6  '6 = SMS Software New
                         ' Creates the asset before looking up the template, so the call can be
                         ' linked to the new asset id.
-                        intAssetID = AddSMSSoftwareToIxvadorAssets(intProductLanguage, strProductName, strProductVersion, strCompanyName, intSMSID)
+                        intAssetID = AddSMSSoftwareToIxvadorAssets(intSMSID, strProductName, strProductVersion, strCompanyName, intProductLanguage)
                         intIxvadorAssetTemplateID = GetTemplateByException(intIxvadorAssetExceptionID, dstIxvadorAssetException)
                         If intIxvadorAssetTemplateID <> 0 And DisableExceptionLogging = False Then
                             LogException(intAssetID, intIxvadorAssetTemplateID, "")
@@ -721,36 +719,36 @@ Public Class ManageSMSSoftware
                         If intSMSProductID <> 0 Then
 
                             'Get Added Software
-                            dstSMSAddedtware = New DataSet
+                            dstSMSAddedSoftware = New DataSet
                             ' Products on this computer in the new (_TMP) inventory. The WHERE
                             ' on AssetTypeID keeps only products that already have a software
                             ' asset, so products first seen in this run are included.
                             strSQL = "SELECT DISTINCT TOP 100 PERCENT dbo.SoftwareInventory_TMP.ProductId, dbo.SoftwareProduct_TMP.ProductName, dbo.tbl_IxvadorAssets.AssetID, dbo.tbl_IxvadorAsset_SMS_Software_Noise.NoiseFilterID " & _
                                      "FROM dbo.tbl_IxvadorAsset_SMS_Software_Noise RIGHT OUTER JOIN dbo.tbl_IxvadorAssets ON dbo.tbl_IxvadorAsset_SMS_Software_Noise.AssetID = dbo.tbl_IxvadorAssets.AssetID RIGHT OUTER JOIN dbo.SoftwareInventory_TMP INNER JOIN dbo.SoftwareProduct_TMP ON dbo.SoftwareInventory_TMP.ProductId = dbo.SoftwareProduct_TMP.ProductId ON dbo.tbl_IxvadorAssets.SMSID = dbo.SoftwareInventory_TMP.ProductId " & _
                                      "WHERE (dbo.SoftwareInventory_TMP.ClientId = " & intSMSProductID.ToString & ") AND (dbo.tbl_IxvadorAssets.AssetTypeID = 26) ORDER BY dbo.SoftwareInventory_TMP.ProductId"
-                            dstSMSAddedtware = SqlHelper.ExecuteDataset(strIxvadorAssetsConnectionString, CommandType.Text, strSQL)
+                            dstSMSAddedSoftware = SqlHelper.ExecuteDataset(strIxvadorAssetsConnectionString, CommandType.Text, strSQL)
 
                             'Get Removed Software
-                            dstSMSRemovedtware = New DataSet
+                            dstSMSRemovedSoftware = New DataSet
                             ' The same query against the committed inventory, which still
                             ' holds the previous run because the commit package has not run
                             ' yet.
                             strSQL = "SELECT DISTINCT TOP 100 PERCENT dbo.SoftwareInventory.ProductId, dbo.SoftwareProduct.ProductName, dbo.tbl_IxvadorAssets.AssetID, dbo.tbl_IxvadorAsset_SMS_Software_Noise.NoiseFilterID " & _
                                      "FROM dbo.tbl_IxvadorAsset_SMS_Software_Noise RIGHT OUTER JOIN dbo.tbl_IxvadorAssets ON dbo.tbl_IxvadorAsset_SMS_Software_Noise.AssetID = dbo.tbl_IxvadorAssets.AssetID RIGHT OUTER JOIN dbo.SoftwareInventory INNER JOIN dbo.SoftwareProduct ON dbo.SoftwareInventory.ProductId = dbo.SoftwareProduct.ProductId ON dbo.tbl_IxvadorAssets.SMSID = dbo.SoftwareInventory.ProductId " & _
                                      "WHERE (dbo.SoftwareInventory.ClientId = " & intSMSProductID.ToString & ") And (dbo.tbl_IxvadorAssets.AssetTypeID = 26) ORDER BY dbo.SoftwareInventory.ProductId"
-                            dstSMSRemovedtware = SqlHelper.ExecuteDataset(strIxvadorAssetsConnectionString, CommandType.Text, strSQL)
+                            dstSMSRemovedSoftware = SqlHelper.ExecuteDataset(strIxvadorAssetsConnectionString, CommandType.Text, strSQL)
 
                             strSoftwareAdded = ""
                             'Check For Added Records Limited To Noise Filter Products
-                            For j = 0 To dstSMSAddedtware.Tables(0).Rows.Count - 1
-                                If IsDBNull(dstSMSAddedtware.Tables(0).Rows.Item(j)("ProductId")) = False Then intSMSID = dstSMSAddedtware.Tables(0).Rows.Item(j)("ProductId") Else intSMSID = 0
-                                If IsDBNull(dstSMSAddedtware.Tables(0).Rows.Item(j)("ProductName")) = False Then strProductName = dstSMSAddedtware.Tables(0).Rows.Item(j)("ProductName") Else strProductName = ""
-                                If IsDBNull(dstSMSAddedtware.Tables(0).Rows.Item(j)("NoiseFilterID")) = False Then intNoiseFilterID = dstSMSAddedtware.Tables(0).Rows.Item(j)("NoiseFilterID") Else intNoiseFilterID = 0
+                            For j = 0 To dstSMSAddedSoftware.Tables(0).Rows.Count - 1
+                                If IsDBNull(dstSMSAddedSoftware.Tables(0).Rows.Item(j)("ProductId")) = False Then intSMSID = dstSMSAddedSoftware.Tables(0).Rows.Item(j)("ProductId") Else intSMSID = 0
+                                If IsDBNull(dstSMSAddedSoftware.Tables(0).Rows.Item(j)("ProductName")) = False Then strProductName = dstSMSAddedSoftware.Tables(0).Rows.Item(j)("ProductName") Else strProductName = ""
+                                If IsDBNull(dstSMSAddedSoftware.Tables(0).Rows.Item(j)("NoiseFilterID")) = False Then intNoiseFilterID = dstSMSAddedSoftware.Tables(0).Rows.Item(j)("NoiseFilterID") Else intNoiseFilterID = 0
                                 blnFound = False
                                 strSQL = "ProductId = " & intSMSID.ToString
                                 ' A product present in both sets is unchanged. One only in the
                                 ' new set is reported as added.
-                                drwSMSID = dstSMSRemovedtware.Tables(0).Select(strSQL)          'Compare Added Software With Removed
+                                drwSMSID = dstSMSRemovedSoftware.Tables(0).Select(strSQL)          'Compare Added Software With Removed
                                 If drwSMSID.Length <> 0 Then
                                     blnFound = True
                                 ElseIf intNoiseFilterID = 1 Or intNoiseFilterID = 2 Then
@@ -775,15 +773,15 @@ Public Class ManageSMSSoftware
 
                             strSoftwareRemoved = ""
                             'Check For Removed Records
-                            For j = 0 To dstSMSRemovedtware.Tables(0).Rows.Count - 1
-                                If IsDBNull(dstSMSRemovedtware.Tables(0).Rows.Item(j)("ProductId")) = False Then intSMSID = dstSMSRemovedtware.Tables(0).Rows.Item(j)("ProductId") Else intSMSID = 0
-                                If IsDBNull(dstSMSRemovedtware.Tables(0).Rows.Item(j)("ProductName")) = False Then strProductName = dstSMSRemovedtware.Tables(0).Rows.Item(j)("ProductName") Else strProductName = ""
-                                If IsDBNull(dstSMSRemovedtware.Tables(0).Rows.Item(j)("NoiseFilterID")) = False Then intNoiseFilterID = dstSMSRemovedtware.Tables(0).Rows.Item(j)("NoiseFilterID") Else intNoiseFilterID = 0
+                            For j = 0 To dstSMSRemovedSoftware.Tables(0).Rows.Count - 1
+                                If IsDBNull(dstSMSRemovedSoftware.Tables(0).Rows.Item(j)("ProductId")) = False Then intSMSID = dstSMSRemovedSoftware.Tables(0).Rows.Item(j)("ProductId") Else intSMSID = 0
+                                If IsDBNull(dstSMSRemovedSoftware.Tables(0).Rows.Item(j)("ProductName")) = False Then strProductName = dstSMSRemovedSoftware.Tables(0).Rows.Item(j)("ProductName") Else strProductName = ""
+                                If IsDBNull(dstSMSRemovedSoftware.Tables(0).Rows.Item(j)("NoiseFilterID")) = False Then intNoiseFilterID = dstSMSRemovedSoftware.Tables(0).Rows.Item(j)("NoiseFilterID") Else intNoiseFilterID = 0
                                 blnFound = False
                                 strSQL = "ProductId = " & intSMSID.ToString
                                 ' A product in the committed set that is missing from the new
                                 ' set is reported as removed.
-                                drwSMSID = dstSMSAddedtware.Tables(0).Select(strSQL)                'Compare Removed Software With Added
+                                drwSMSID = dstSMSAddedSoftware.Tables(0).Select(strSQL)                'Compare Removed Software With Added
                                 If drwSMSID.Length <> 0 Then
                                     blnFound = True
                                 ElseIf intNoiseFilterID = 1 Or intNoiseFilterID = 2 Then
@@ -802,10 +800,10 @@ Public Class ManageSMSSoftware
                                 End If
                             End If
 
-                            dstSMSAddedtware.Dispose()
-                            dstSMSAddedtware = Nothing
-                            dstSMSRemovedtware.Dispose()
-                            dstSMSRemovedtware = Nothing
+                            dstSMSAddedSoftware.Dispose()
+                            dstSMSAddedSoftware = Nothing
+                            dstSMSRemovedSoftware.Dispose()
+                            dstSMSRemovedSoftware = Nothing
                         End If
                     Next
                 End If
@@ -815,7 +813,7 @@ Public Class ManageSMSSoftware
             dstSQLRecords = Nothing
 
             'Run DTS Package (Commit Changes From Linked SMS Tables To VerasAssets Tables)
-            If objSystemTools.ExecuteDTSPackage("Commit_Software_Data_SMS_To_IxvadorAssets", strDTSServer, strDTSUsername, strDTSPassword, 0) = False Then
+            If objSystemTools.ExecuteDTSPackage("Commit_Software_Data_SMS_To_IxvadorAssets", strDTSServer, strDTSUsername, strDTSPassword, DTSExecutionMode.Server) = False Then
                 strTemp = objSystemTools.DTSErrorMessage
                 Logging.WriteToLogFile(strDebugLogFileName, Now & ">> DTS Package Failed: Commit_Software_Data_SMS_To_IxvadorAssets" & strTemp)
             Else
@@ -968,31 +966,29 @@ Public Class ManageSMSSoftware
     ''' </summary>
     Public Function GetTemplateByException(ByVal intAssetExceptionID As Integer, ByVal objAssetExceptions As DataSet) As Integer
 
-        Dim blnIsActive As Boolean = False
+        Dim blnIsDisabled As Boolean = False
         Dim drwExceptions() As DataRow
         Dim intTemplateID As Integer
         Dim strSQL As String
 
-        drwExceptions = objAssetExceptions.Tables(0).Select(strSQL)                                             'Search Existing Exceptions For Match
         strSQL = "AssetExceptionID = " & intAssetExceptionID.ToString
-        drwExceptions = objAssetExceptions.Tables(0).Select(strSQL)
+        drwExceptions = objAssetExceptions.Tables(0).Select(strSQL)                                             'Search Existing Exceptions For Match
         If drwExceptions.Length <> 0 Then
             If IsDBNull(drwExceptions(0).Item("TemplateID")) = False Then intTemplateID = drwExceptions(0).Item("TemplateID") Else intTemplateID = 0
             If IsDBNull(drwExceptions(0).Item("Status")) = False Then
-                ' blnIsActive set to True forces template 0 below. A template is returned only
-                ' when Status is non-null and true.
+                ' A template is returned only when Status is non-null and true.
                 If CBool(drwExceptions(0).Item("Status")) = False Then                                          'If No Template Or Exception Inactive Then Set Template As Requiring No Call Log
-                    blnIsActive = True
+                    blnIsDisabled = True
                 Else
-                    blnIsActive = False
+                    blnIsDisabled = False
                 End If
             Else
-                blnIsActive = True
+                blnIsDisabled = True
             End If
         Else
             intTemplateID = 0
         End If
-        If blnIsActive = True Then intTemplateID = 0
+        If blnIsDisabled = True Then intTemplateID = 0
 
         Return intTemplateID
 
