@@ -532,7 +532,7 @@ Public Class ManageSMSPCData
         Dim strFilter As String
         Dim objDataRows() As DataRow
         Dim objDataRow As DataRow
-        Dim blnSerialNumberMatch As Boolean
+        Dim blnIsNewPC As Boolean
         Dim objIxvadorAssetDetails As IxvadorAssetDetails
         Dim intCurIxvadorAssetsSMSID As Integer
         Dim objSMSIPAddresses As DataSet
@@ -621,13 +621,13 @@ Public Class ManageSMSPCData
                     'PC it is still the same device.
                     'If we locate an existing PC with the same serial number then we will simply change it's unique SMS ID and thus avoid disabling the existing PC and adding another one.
 
-                    blnSerialNumberMatch = True
+                    blnIsNewPC = True
 
                     'The only way to be 100% certain this is the same PC is to ensure that the serial numbers match.
                     If strSerialNumber <> "" Then
                         ' The serial lookup ignores asset type, so an asset already moved to type
                         ' 27 is found here and set back to type 24 below. An empty serial is never
-                        ' looked up, so such a PC is always added as new. blnSerialNumberMatch
+                        ' looked up, so such a PC is always added as new. blnIsNewPC
                         ' stays True when no asset has this serial, or when the SMS PC of the
                         ' asset that has it is still in SMS (two PCs share the serial), and
                         ' becomes False otherwise.
@@ -635,12 +635,12 @@ Public Class ManageSMSPCData
                         objDataRows = objIxvadorAssets.Tables(0).Select("AssetID = " & intAssetID.ToString & " AND SMSID > 0")
                         If intAssetID <> -99 AndAlso (objDataRows.Length = 0 OrElse objComputers.Tables(0).Select("MachineID = " & objDataRows(0)("SMSID").ToString).Length = 0) Then
                             'An itinerant PC has been re-imaged and thus given a new Unique SMS ID.
-                            blnSerialNumberMatch = False
+                            blnIsNewPC = False
                         End If
                     End If
 
                     'There is no match on the serial number within Ixvador Assets, so this is a new PC which has been discovered - insert this into Ixvador Assets.
-                    If blnSerialNumberMatch = True Then
+                    If blnIsNewPC = True Then
                         intException = 1
                         intAssetID = AddSMSPCToIxvadorAssets(intMachineID, strAssetDisplayID, strSerialNumber, strModel, strManufacturer, strLastLoggedOnUsername)
                     Else                    'The serial numbers match, so we simply update the SMSID of the existing PC and also update everything else.
@@ -738,7 +738,7 @@ Public Class ManageSMSPCData
 
                         ' Empty or null addresses are skipped rather than compared.
                         If strIPAddress <> "" Then
-                            strFilter = "IPAddress0 = '" & (strIPAddress) & "'"
+                            strFilter = "IPAddress0 = '" & strIPAddress & "'"
                             datarowsObj = objIxvadorAssetsIPAddresses.Tables(0).Select(strFilter)
                             If datarowsObj.Length = 0 Then      'No match, so IP Address missing from the latest snapshot
                                 blnIPAddressFound = False
@@ -1056,18 +1056,15 @@ Public Class ManageSMSPCData
     ''' <summary>
     ''' Returns the TemplateID only when the exception row exists with a non-null TemplateID and
     ''' Status True. For example, Status 1 with TemplateID 7 gives 7, and Status 0 or null gives 0.
-    ''' blnStatus True here means the template is disabled.
     ''' </summary>
     Public Function GetTemplateByException(ByVal intAssetExceptionID As Integer, ByVal objAssetExceptions As DataSet) As Integer
 
         'Get the relevant exception template if one exists based on the AssetExceptionID provided, return the TemplateID
 
-        Dim blnStatus As Boolean = False
+        Dim blnIsDisabled As Boolean = False
         Dim strFilter As String
         Dim datarows() As DataRow
         Dim intTemplateID As Integer
-
-        datarows = objAssetExceptions.Tables(0).Select(strFilter)
 
         'Get the asset exception details
         strFilter = "AssetExceptionID = " & intAssetExceptionID.ToString
@@ -1081,9 +1078,9 @@ Public Class ManageSMSPCData
 
             'Check if the template is enabled or not.
             If Not IsDBNull(datarows(0).Item("Status")) Then
-                If CBool(datarows(0).Item("Status")) = False Then blnStatus = True Else blnStatus = False
+                If CBool(datarows(0).Item("Status")) = False Then blnIsDisabled = True Else blnIsDisabled = False
             Else
-                blnStatus = True
+                blnIsDisabled = True
             End If
 
         Else
@@ -1091,7 +1088,7 @@ Public Class ManageSMSPCData
         End If
 
         'Disabled templates are not used, so no call is logged for them.
-        If blnStatus = True Then intTemplateID = 0
+        If blnIsDisabled = True Then intTemplateID = 0
 
         Return intTemplateID
 
