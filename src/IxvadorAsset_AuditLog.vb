@@ -162,7 +162,7 @@ Public Class IxvadorAsset_AuditLog
 
         ' A Nothing description is stored as an empty string, not NULL.
         intReplicate = SqlHelper.ExecuteNonQuery(_strConnectionString, Data.CommandType.Text, strQuery2, _
-                    New SqlParameter("@Description", CObj(If(strActionDesc, ""))))
+                    New SqlParameter("@Description", If(strActionDesc, "")))
 
         Update_AuditLog = intAssetActionCount
 

@@ -220,7 +220,7 @@ Public Class ZenleVioSystemTools
 
         dbs = Nothing
         objProxy = Nothing
-        objCredentials = Nothing
+        objProxyCredentials = Nothing
         objCredentials = Nothing
 
         Return intID
@@ -297,7 +297,7 @@ Public Class ZenleVioSystemTools
 
         dbs = Nothing
         objProxy = Nothing
-        objCredentials = Nothing
+        objProxyCredentials = Nothing
         objCredentials = Nothing
 
         Return intID
@@ -1000,7 +1000,7 @@ Public Class ZenleVioSystemTools
           Server, _
           UID, _
           PWD, _
-          0) Then
+          DTSExecutionMode.Server) Then
 
             strReturnMessage = DTSErrorMessage
         End If
@@ -1025,7 +1025,7 @@ Public Class ZenleVioSystemTools
           Server, _
           UID, _
           PWD, _
-          0) Then
+          DTSExecutionMode.Server) Then
 
             strReturnMessage = DTSErrorMessage
         End If
@@ -1035,9 +1035,9 @@ Public Class ZenleVioSystemTools
     End Function
 
     ''' <summary>
-    ''' Loads a DTS package stored on Server and runs it. SecFlag 0 uses a SQL Server login with UID
-    ''' and PWD, and any other value uses a trusted connection. Returns True only when every step
-    ''' reports success. DTSErrorMessage holds a per-step report either way.
+    ''' Loads a DTS package stored on Server and runs it. SecFlag DTSExecutionMode.Server uses a SQL
+    ''' Server login with UID and PWD, and any other value uses a trusted connection. Returns True
+    ''' only when every step reports success. DTSErrorMessage holds a per-step report either way.
     ''' </summary>
     Public Function ExecuteDTSPackage( _
      ByVal PackageName As String, _
@@ -1055,7 +1055,7 @@ Public Class ZenleVioSystemTools
 
         _strDTSErrorMessage = ""
 
-        If SecFlag = 0 Then
+        If SecFlag = DTSExecutionMode.Server Then
             oFlags = DTS.DTSSQLServerStorageFlags.DTSSQLStgFlag_Default
         Else
             oFlags = DTS.DTSSQLServerStorageFlags.DTSSQLStgFlag_UseTrustedConnection
