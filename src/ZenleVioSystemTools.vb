@@ -753,7 +753,6 @@ Public Class ZenleVioSystemTools
         Dim strDueDate As String = ""
         Dim intNumDaysOut As Integer
         Dim intDaysAdded As Integer
-        Dim intDayIsFound As Boolean
         Dim blnDayIsFound As Boolean
         Dim blnAbsoluteMins As Boolean = False
         Dim intUpdatedQuickDueDate As Integer = -1
@@ -826,7 +825,6 @@ Public Class ZenleVioSystemTools
                     ' With vbSunday, Sunday is 1 and Saturday is 7, so 2 to 6 are Monday to
                     ' Friday.
                     iDayOfWeek = Weekday(datCallDate, vbSunday)
-                    iNewMins = iDayOfWeek
 
                     If intNumWorkingMins > 0 Then
 
@@ -880,7 +878,7 @@ Public Class ZenleVioSystemTools
                         ' leaves 30, and Tuesday goes to -480 and back to 30. The due time is
                         ' Tuesday 09:00, four days on.
                         If intNumDaysOut > 0 Then
-                            intDayIsFound = False
+                            blnDayIsFound = False
                             intDaysAdded = 0
                             ' The end time must be later than the start time. With a working day
                             ' of zero or fewer minutes, intNumDaysOut never falls and this loop
@@ -896,10 +894,10 @@ Public Class ZenleVioSystemTools
                                     intNumDaysOut = intNumDaysOut - intDayWorkingMins
                                     If intNumDaysOut <= 0 Then
                                         intNumDaysOut = intNumDaysOut + intDayWorkingMins
-                                        intDayIsFound = True
+                                        blnDayIsFound = True
                                     End If
                                 End If
-                            Loop Until intDayIsFound = True
+                            Loop Until blnDayIsFound = True
 
                             iNewMins = intStartTimeInMins + intNumDaysOut
                             ' Only the date comes from this addition. The time of day comes from
