@@ -152,7 +152,6 @@ Public Class OpenConfirmation
     Public Function SetOpenConfirmation() As Boolean
 
         Dim blnFlag As Boolean = False
-        Dim intCt As Integer
         Dim objRs As SqlDataReader
         Dim strQuery As String
 
@@ -161,11 +160,9 @@ Public Class OpenConfirmation
 
         objRs = SqlHelper.ExecuteReader(_strConnectionString, CommandType.Text, strQuery)
 
-        intCt = 0
         If objRs.Read() Then
 
             blnFlag = True
-            intCt = intCt + 1
             ' Concatenating with "" turns a DBNull column into an empty string instead of
             ' throwing, so Subject and Message are never Nothing after a successful load.
             _strSubject = "" & objRs.Item("Subject")

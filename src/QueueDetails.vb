@@ -395,7 +395,6 @@ Public Class QueueDetails
     Public Function GetQueueDetails() As Boolean
 
         Dim blnFlag As Boolean = False
-        Dim intCt As Integer
         Dim objRs As SqlDataReader
         Dim strQuery As String
 
@@ -413,11 +412,9 @@ Public Class QueueDetails
 
         objRs = SqlHelper.ExecuteReader(_strConnectionString, CommandType.Text, strQuery)
 
-        intCt = 0
         If objRs.Read() Then
 
             blnFlag = True
-            intCt = intCt + 1
             ' Concatenating with "" maps a NULL column to an empty string, so every string
             ' loaded here is non-Nothing after a successful read.
             _strQueueName = "" & objRs.Item("QueueName")
