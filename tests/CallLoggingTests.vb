@@ -1,5 +1,5 @@
 ''' <summary>
-''' Job 14: ZenleVioSystemTools.LogCallByTemplate logs a call for an asset from a template, with its
+''' ZenleVioSystemTools.LogCallByTemplate logs a call for an asset from a template, with its
 ''' audit entries. Queue 1 of the seed rows sends open confirmations and assignment alerts.
 ''' </summary>
 Public Class CallLoggingTests

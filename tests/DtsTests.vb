@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 
 ''' <summary>
-''' Job 15: ZenleVioSystemTools.ExecuteDTSPackage runs a package stored in msdb; CreateBackup and
+''' ZenleVioSystemTools.ExecuteDTSPackage runs a package stored in msdb; CreateBackup and
 ''' RestoreBackup run the IxvadorAssets backup and restore packages with a SQL Server login.
 ''' </summary>
 Public Class DtsTests

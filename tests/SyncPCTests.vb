@@ -1,7 +1,7 @@
 Imports System.IO
 
 ''' <summary>
-''' Jobs 17 and 18: ManageSMSPCData brings the SMS sample's four PCs (stubs/SMS/SMS.sql) into the
+''' ManageSMSPCData brings the SMS sample's four PCs (stubs/SMS/SMS.sql) into the
 ''' register, first by the initial import and then by synchronisations that raise exceptions 1 to 5.
 ''' </summary>
 Public Class SyncPCTests

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 19 and 20: ManageSMSSoftware brings the SMS sample's four products (stubs/SMS/SMS.sql) into
+''' ManageSMSSoftware brings the SMS sample's four products (stubs/SMS/SMS.sql) into
 ''' the register as type 26 assets, counts licences and reports software changes per PC.
 ''' </summary>
 Public Class SyncSoftwareTests
